@@ -108,7 +108,7 @@ Partial Public Class SDOrder
 		' When GDocument rejects the document, the edit is cancelled and UpdateOK is cleared, so
 		' nothing is written.
 		If Not CBool(mGD.Execute("DocUpdate", Params, 0)) Then
-			ISAFObject_CancelUpdate()
+			CancelUpdate()
 			mData.let_Attributes(ISAFObjectAttributeEnum.SAFObjectAttrUpdateOK, False)
 			ISAFObject_Update = False
 			Exit Function

@@ -39,7 +39,7 @@ Partial Public Class SDSupply
         On Error GoTo 0
 2:      If doc Is Nothing Then
             'DocObj
-3:          ParamsValue(pParams, "DocObj") = mSAFConnect.Parent.InitObject(Me.SAFType, "", "ID=" & CStr(ParamsValue(pParams, "ID", "1")), "", SAFRecordSetType.Dynaset)
+3:          ParamsValue(pParams, "DocObj") = mSAFConnect.Parent.InitObject(Me.ISAFObject_SAFType, "", "ID=" & CStr(ParamsValue(pParams, "ID", "1")), "", SAFRecordSetType.Dynaset)
 4:      End If
 
 5:      doc = mSAFConnect.Parent.NewObject("GDocument")

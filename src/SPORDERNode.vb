@@ -1,7 +1,7 @@
 Option Compare Text
 
 Imports Mellaria.SAF.SAFTypeLibNET
-Imports Mellaria.SAF.SAFParamsTypeLib.ISAFParams
+Imports Mellaria.SAF.SAFParamsTypeLib
 Imports Mellaria.SAF.ServFunctions.SAFServFunctions
 ''' <summary>
 ''' With ClassInterfaceType.None and ISAFObject as the default interface, COM clients see only

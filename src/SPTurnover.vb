@@ -51,7 +51,7 @@ Partial Public Class SPTurnover
         ' Builds a filter string from the ID entry, e.g. an ID of 42 gives "ID=42". The object is
         ' opened as a static recordset through the connection's parent, not through mData, so the
         ' cursor of this record is not moved.
-        obj = mSAFConnect.Parent.InitObject(SAFType, "", "ID=" & CStr(ParamsValue(pParams, "ID", "1")), "", SAFRecordSetType.SAFStatic)
+        obj = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, "", "ID=" & CStr(ParamsValue(pParams, "ID", "1")), "", SAFRecordSetType.SAFStatic)
 
         If SAFServFunctions.FillCodes(obj) Then
             ParamsValue(pParams, "ReturnID") = obj.Field("ID")
