@@ -84,8 +84,27 @@ Partial Public Class SDOrder
     End Function
 
     Public Function CreateMOOrder(ByRef pParams As ISAFParams) As Object
+        Dim o As ISAFObject
+        Dim mCallBack As ISAFCallback
+        Dim vResult As Object = Nothing
 
-        Return Nothing
+        If CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_Debug_Mode)) Or CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_CustomizeMD_Mode)) Then
+
+            o = mSAFConnect.Parent.NewObject("GDocument")
+
+            ParamsValue(pParams, "SourceDoc") = "SDOrder"
+            ParamsValue(pParams, "TargetDoc") = "MOOrder"
+            o.Execute("CreateDocument", pParams, 0)
+            o = Nothing
+        Else
+            If pParams.Exists("CallBack") Then
+                mCallBack = ParamsValue(pParams, "CallBack")
+                mCallBack.MsgBox(1001, mSAFConnect.Parent.Translate("Mes_NotEnabled", SAFLanguageEnum.SAF_Language_ENU, SAFLanguageEnum.SAF_Language_DES), SAFMsgBoxStyle.SAF_MsgBox_Exclamation, "", "", 0)
+                mCallBack = Nothing
+            End If
+        End If
+
+        Return vResult
     End Function
     ''' <summary>
     ''' If params is Nothing, a new set is created and returned to the caller through ByRef. pID is

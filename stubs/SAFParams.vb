@@ -82,7 +82,7 @@ Namespace SAFParamsTypeLib
         End Function
 
         Public Shared Function Describe(value As Object) As String
-            If TypeOf value Is String Then Return CStr(value)
+            If TypeOf value Is String OrElse TypeOf value Is Boolean Then Return CStr(value)
             If TypeOf value Is Array Then
                 Dim parts As New List(Of String)
                 For Each v In DirectCast(value, Array)

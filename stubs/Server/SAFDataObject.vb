@@ -1,7 +1,8 @@
 ' Part of the stand-in for the framework's server: the generic data object that holds the fields,
 ' query and rows of a business object (GetISAFObjectImpl), of a table or view by name (NewObject),
-' or of an SQL text (InitObject, read-only). Rows are loaded into memory; Update writes the
-' current row back with parameters. A document (a table L_<name> exists) writes GDOCUMENT and L_<name>.
+' or of an SQL text (InitObject, read-only). Rows are loaded into memory; Update writes the current
+' row back with parameters once the parent business object's IsValid passes. A document (a table
+' L_<name> exists) writes GDOCUMENT and L_<name>.
 Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Mellaria.SAF.SAFTypeLibNET
@@ -233,13 +234,15 @@ Namespace Server
             Return Load()
         End Function
 
+        ''' <summary>Appends a blank row (0, "" or False by field type, or the field's default) and
+        ''' makes it current. Only the defaults and what is set later are written by Update.</summary>
         Public Function AddNew() As Boolean Implements ISAFObject.AddNew
             If mReadOnly Then Return False
             Dim row As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
             mChanged.Clear()
             For Each f As SAFField In mFields
                 If f.Name = "" OrElse f.IsLink Then Continue For
-                row(f.Name) = f.DefaultValue
+                row(f.Name) = If(f.DefaultValue, {CObj(0), CObj(0), CObj(""), Nothing, CObj(False), Nothing}(f.Kind))
                 If f.DefaultValue IsNot Nothing Then mChanged.Add(f.Name)
             Next
             mRows.Add(row)
@@ -305,6 +308,8 @@ Namespace Server
         Public Function Update() As Boolean Implements ISAFObject.Update
             Dim row = Current
             If row Is Nothing OrElse mReadOnly Then Return False
+            ' The business object's rules are checked before anything is written.
+            If mParent IsNot Nothing AndAlso Not mParent.IsValid Then Return False
             For Each link In mLinks.Values.ToList()
                 If link IsNot Nothing AndAlso CBool(link.Attributes(ISAFObjectAttributeEnum.IsDirty)) Then link.Update()
             Next
