@@ -236,11 +236,11 @@ Partial Public Class SDOrder
             ' Child rows (IDFirst set) ship in proportion to their parent: child quantity × parent
             ' shipped ÷ parent quantity. For example, a parent of 10 with 4 shipped and a child of
             ' 5 gives 2. A parent quantity of 0 gives 0.
-            mSAFConnect.ExecuteSQL("INSERT INTO SPShipmentRow (IDSDOrderRow, SortNo, IDSAFUser, IDGRArticle, ShippedQuantity, SourceIDFirst, IDDRstore) SELECT R.ID, S.SortNo, " _
+            mSAFConnect.ExecuteSQL("INSERT INTO SPShipmentRow (IDSDOrderRow, SortNo, IDSAFUser, IDGRArticle, ShippedQuantity, SourceIDFirst, IDDRstore) SELECT R.ID, REL.SortNo, " _
                             & lUserID _
                             & ", R.IDGRArticle, (case when R.IDFirst IS NULL then R.ShippedQuantity else ISNULL(R1.ShippedQuantity,0)*R.Quantity*(case when R1.Quantity=0 then 0 else 1/R1.Quantity end) end), ISNULL(R.IDFirst,R.ID), (case when R.CompletionType=N'' then (case when R.IDDRStore is null then " _
                             & If(lDRStore = 0, "NULL", CStr(lDRStore)) & " else R.IDDRStore end ) else NULL end) FROM (GDocRel REL INNER JOIN SDOrderRow R ON REL.IDPrevDoc=R.IDDoc) LEFT JOIN SDOrderRow R1 on R1.ID=R.IDFirst WHERE REL.SessionID=" _
-                            & lSessionID & " AND (R.ShippedQuantity<>0 OR (R.IDSDOrder IS NULL AND EXISTS(SELECT * FROM SDOrderRow X WHERE S.IDSDOrder=X.IDDoc AND X.ID=R.IDFirst)))", SQLExecuteEnum.SQLCommitExecute)
+                            & lSessionID & " AND (R.ShippedQuantity<>0 OR (R.IDSDOrder IS NULL AND EXISTS(SELECT * FROM SDOrderRow X WHERE REL.IDPrevDoc=X.IDDoc AND X.ID=R.IDFirst)))", SQLExecuteEnum.SQLCommitExecute)
         Else
             mSAFConnect.ExecuteSQL("DELETE FROM SPShipment WHERE IDSAFUser=" & lUserID, SQLExecuteEnum.SQLExecute)
             mSAFConnect.ExecuteSQL("DELETE FROM SPShipmentRow WHERE IDSAFUser=" & lUserID, SQLExecuteEnum.SQLExecute)
