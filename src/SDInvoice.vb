@@ -278,7 +278,7 @@ Public Class SDInvoice
                                                   "where D.ID=" & mData.Field("ID") & vbCrLf & _
                                                   vbTab & "and V.IsCertified=0" & vbCrLf & _
                                                   vbTab & "and (D.IDBRAccount=R.IDBRAccount or (D.IDBRAccount is null and R.IDBRAccount is null))" & vbCrLf & _
-                                                  vbTab & "and isnull(D.IDBRAccount,0)<>" & CStr(mData.Field("IDBRAccount")), , , , SAFRecordSetType.SAFOpenForwardOnlyRS)
+                                                  vbTab & "and isnull(D.IDBRAccount,0)<>" & CStr(CLng(mData.Field("IDBRAccount"))), , , , SAFRecordSetType.SAFOpenForwardOnlyRS)
 
         ' The query above picks voucher rows of uncertified vouchers that carry the bank account
         ' stored on GDocument (NULL matching NULL), but only when the stored account differs from
@@ -704,7 +704,7 @@ ErrorHandler:
 
         ' A DocObj already in Params is used as is. Otherwise the invoice named by ID(1) is
         ' loaded.
-        If IsReference(ParamsValue(Params, "DocObj")) Then
+        If TypeOf ParamsValue(Params, "DocObj") Is ISAFObject Then
             bDoc = ParamsValue(Params, "DocObj")
         Else
             bDoc = mSAFConnect.Parent.InitObject(Me.SAFType, , "ID=" & CStr(ParamsValue(Params, "ID", 1)), , SAFRecordSetType.SAFFixedParamsQuerryRS)
@@ -906,6 +906,8 @@ CleanUp:
                 Return AfterUpdate(Params)
             Case "ChangeCurrency"
                 Return ChangeCurrency(Params)
+            Case "ChangeDealState"
+                Return ChangeDealState(Params)
             Case "CreateBankIncome"
                 Return CreateBankIncome(Params)
             Case "CreateBDBookingO"

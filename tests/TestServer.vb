@@ -101,8 +101,12 @@ Public Class RecordingCallback
 End Class
 
 Public Module Check
-    ''' <summary>Compares values by their text, so 4, 4L and 4.0 are the same.</summary>
+    ''' <summary>Compares numbers by value and other values by their text.</summary>
     Public Sub Same(expected As Object, actual As Object)
+        If TypeOf expected Is ValueType AndAlso Not TypeOf expected Is Boolean AndAlso IsNumeric(actual) Then
+            Assert.Equal(CDec(expected), CDec(actual))
+            Return
+        End If
         Assert.Equal(Convert.ToString(expected, Globalization.CultureInfo.InvariantCulture), Convert.ToString(actual, Globalization.CultureInfo.InvariantCulture))
     End Sub
 End Module

@@ -1,7 +1,8 @@
 ' The example host: it does the server's part for one verb per call on a database file.
 '   SAFHost <file> [--user N] [--debug-mode] [--answer yes|no] <verb> …
 '   structure                                 UpdateTableStruc on the twelve objects
-'   add <Object> F=V …                        AddNew, fields, IsValid, Update; prints the ID or the error
+'   add <Object> [ID=n] F=V …                 AddNew (or record n), fields, IsValid, Update; prints the
+'                                             ID or the error
 '   exec <Object> <Command> [ID] [K=V …]      Execute; prints the result and the params after the call
 '   delete <Object> <ID>                      Delete
 '   sql "<statement>"                         runs it; prints the rows of a SELECT
@@ -70,12 +71,20 @@ Module Program
         Console.WriteLine("structure of " & Objects.Length & " objects")
     End Sub
 
+    ''' <summary>A first pair ID=n saves record n instead of a new one.</summary>
     Sub Add(server As SAFServer, name As String, fields As IEnumerable(Of String))
-        Dim obj = server.NewObject(name)
-        obj.Init()
-        obj.AddNew()
-        For Each f In fields
-            Dim p = Pair(f)
+        Dim pairs = fields.Select(AddressOf Pair).ToList()
+        Dim obj As ISAFObject
+        If pairs.Count > 0 AndAlso pairs(0)(0) = "ID" Then
+            obj = server.InitObject(name, , "ID=" & CInt(pairs(0)(1)))
+            If obj.EOF Then Throw New ArgumentException(name & " " & pairs(0)(1) & " not found")
+            pairs.RemoveAt(0)
+        Else
+            obj = server.NewObject(name)
+            obj.Init()
+            obj.AddNew()
+        End If
+        For Each p In pairs
             obj.Field(p(0)) = p(1)
         Next
         If obj.IsValid AndAlso obj.Update() Then
