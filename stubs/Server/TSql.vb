@@ -1,7 +1,8 @@
 ' Part of the stand-in for the framework's server: the given SQL is T-SQL for SQL Server. This
 ' rewrites only the T-SQL forms the business objects use into SQLite before the connection runs
-' them: N'…', TOP n, ISNULL(, with (nolock), IF OBJECT_ID … DROP TABLE, DATEADD(day, …),
-' UPDATE a SET … FROM …, DELETE a FROM … and dbo.BillOfMaterialsArticle(n).
+' them: N'…', TOP n, ISNULL(, with (nolock), IF OBJECT_ID … DROP TABLE, DATEADD(day, …), the
+' index name of CREATE INDEX, UPDATE a SET … FROM …, DELETE a FROM … and
+' dbo.BillOfMaterialsArticle(n).
 Imports System.Text.RegularExpressions
 
 Namespace Server
@@ -18,6 +19,8 @@ Namespace Server
             s = Regex.Replace(s, "\bISNULL\s*\(", "IFNULL(", Opts)
             s = Regex.Replace(s, "\bIF\s+OBJECT_ID\s*\(\s*\x01\d+\x02\s*,\s*\x01\d+\x02\s*\)\s+IS\s+NOT\s+NULL\s+DROP\s+TABLE\s+(\w+)", "DROP TABLE IF EXISTS $1", Opts)
             s = Regex.Replace(s, "\bDATEADD\s*\(\s*day\s*,", "DATEADD('day',", Opts)
+            ' Index names are per table in SQL Server and per database in SQLite.
+            s = Regex.Replace(s, "^(\s*CREATE\s+INDEX\s+)(\w+)(\s+ON\s+)(\w+)", "$1$4_$2$3$4", Opts)
             s = Regex.Replace(s, "\bdbo\.BillOfMaterialsArticle\s*\(\s*(\d+)\s*\)",
                 "(SELECT CR.IDGRArticle AS IDGRArticle, CR.IDGRUnit AS IDGRUnit, CR.ID AS IDGRArtCompletionRow, CR.IDDRStore AS IDDRStore, CR.BaseQuantity AS BaseQuantity FROM GRArtCompletion C INNER JOIN GRArtCompletionRow CR ON CR.IDGRArtCompletion=C.ID WHERE C.IDGRArticle=$1)", Opts)
             Dim top = Regex.Match(s, "^(\s*SELECT\s+(?:DISTINCT\s+)?)TOP\s+(\d+)\s+", Opts)
@@ -95,8 +98,9 @@ Namespace Server
             Return If(isView(table), "ID", "rowid")
         End Function
 
-        ' UPDATE a SET … FROM <tables> WHERE … becomes UPDATE <table of a> AS u SET … FROM <tables>
-        ' WHERE u.key = a.key AND (…), because SQLite cannot see the target from an ON clause.
+        ' UPDATE a SET … FROM <tables> WHERE … becomes UPDATE <table of a> AS UpdTarget SET … FROM
+        ' <tables> WHERE UpdTarget.key = a.key AND (…), because SQLite cannot see the target from an
+        ' ON clause.
         Private Function RewriteUpdate(s As String, isView As Func(Of String, Boolean)) As String
             Dim head = Regex.Match(s, "^\s*UPDATE\s+(\w+)\s+SET\s+", Opts)
             If Not head.Success Then Return s
@@ -108,7 +112,7 @@ Namespace Server
             Dim fromList = If(wherePos < 0, s.Substring(fromPos + 4), s.Substring(fromPos + 4, wherePos - fromPos - 4))
             Dim table = TableOf(target, fromList)
             Dim key = KeyOf(table, isView)
-            Dim result = "UPDATE " & table & " AS u SET " & setPart & " FROM " & fromList & " WHERE u." & key & " = " & target & "." & key
+            Dim result = "UPDATE " & table & " AS UpdTarget SET " & setPart & " FROM " & fromList & " WHERE UpdTarget." & key & " = " & target & "." & key
             If wherePos >= 0 Then result &= " AND (" & s.Substring(wherePos + 5) & ")"
             Return result
         End Function
