@@ -59,7 +59,7 @@ Namespace Server
             For Each file In IO.Directory.GetFiles(AppContext.BaseDirectory, "*.dll")
                 Try
                     Assembly.LoadFrom(file)
-                Catch ex As BadImageFormatException
+                Catch ex As Exception When TypeOf ex Is BadImageFormatException OrElse TypeOf ex Is IO.FileLoadException
                 End Try
             Next
             Dim found As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
