@@ -87,7 +87,8 @@ Namespace ServFunctions
         End Sub
 
         Public Function ExistsTable(conn As ISAFConnect, name As String) As Boolean
-            Return CLng(DirectCast(conn, SAFConnect).Scalar("SELECT COUNT(*) FROM sqlite_master WHERE type = 'table' AND name = @p0 COLLATE NOCASE", name)) > 0
+            Dim connect = DirectCast(conn, SAFConnect)
+            Return connect.Exists(name) AndAlso Not connect.IsView(name)
         End Function
 
         ''' <summary>True when the query runs.</summary>

@@ -261,14 +261,15 @@ Namespace Server
             Return names
         End Function
 
-        ''' <summary>The changed columns of the row that the table has, with their values.</summary>
-        Private Function Changes(row As Dictionary(Of String, Object), table As String, exclude As HashSet(Of String)) As List(Of KeyValuePair(Of String, Object))
-            Dim cols = Columns(table)
+        ''' <summary>The changed columns of the row with their values: all of them, or only those the
+        ''' table has and exclude does not name.</summary>
+        Private Function Changes(row As Dictionary(Of String, Object), Optional table As String = Nothing, Optional exclude As HashSet(Of String) = Nothing) As List(Of KeyValuePair(Of String, Object))
+            Dim cols = If(table Is Nothing, Nothing, Columns(table))
             Dim list As New List(Of KeyValuePair(Of String, Object))
             For Each name In mChanged
-                If exclude IsNot Nothing AndAlso exclude.Contains(name) Then Continue For
                 If name.Equals("ID", StringComparison.OrdinalIgnoreCase) OrElse name.Equals("IDREF", StringComparison.OrdinalIgnoreCase) Then Continue For
-                If exclude Is Nothing OrElse cols.Contains(name) Then list.Add(New KeyValuePair(Of String, Object)(name, ToDb(row(name), mFields.Item(name))))
+                If cols IsNot Nothing AndAlso (Not cols.Contains(name) OrElse (exclude IsNot Nothing AndAlso exclude.Contains(name))) Then Continue For
+                list.Add(New KeyValuePair(Of String, Object)(name, ToDb(row(name), mFields.Item(name))))
             Next
             Return list
         End Function
@@ -314,21 +315,16 @@ Namespace Server
                 If link IsNot Nothing AndAlso CBool(link.Attributes(ISAFObjectAttributeEnum.IsDirty)) Then link.Update()
             Next
             Dim lTable = DocTable
-            Dim gCols = If(lTable Is Nothing, Nothing, Columns("GDOCUMENT"))
             Dim id As Object = Nothing
             row.TryGetValue("ID", id)
-            If row Is mNewRow Then
-                If lTable Is Nothing Then
-                    id = Insert(BaseName, Changes(row, BaseName, Nothing))
-                Else
-                    id = Insert("GDOCUMENT", Changes(row, "GDOCUMENT", New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)))
-                    Insert(lTable, Changes(row, lTable, gCols), "IDREF", id)
-                End If
-            ElseIf lTable Is Nothing Then
-                UpdateTable(BaseName, "ID", id, Changes(row, BaseName, Nothing))
+            If row Is mNewRow AndAlso lTable Is Nothing Then
+                id = Insert(BaseName, Changes(row))
+            ElseIf row Is mNewRow Then
+                id = Insert("GDOCUMENT", Changes(row, "GDOCUMENT"))
+                Insert(lTable, Changes(row, lTable, Columns("GDOCUMENT")), "IDREF", id)
             Else
-                UpdateTable("GDOCUMENT", "ID", id, Changes(row, "GDOCUMENT", New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)))
-                UpdateTable(lTable, "IDREF", id, Changes(row, lTable, gCols))
+                ' A document's view writes GDOCUMENT and L_X through its INSTEAD OF trigger.
+                UpdateTable(BaseName, "ID", id, If(lTable Is Nothing, Changes(row), Changes(row, BaseName)))
             End If
             mNewRow = Nothing
             mBefore = Nothing
@@ -366,14 +362,8 @@ Namespace Server
             Dim row = Current
             If row Is Nothing OrElse mReadOnly Then Return False
             If row IsNot mNewRow Then
-                Dim id = row("ID")
-                Dim lTable = DocTable
-                If lTable Is Nothing Then
-                    mConnect.Run("DELETE FROM " & BaseName & " WHERE ID = @p0", id)
-                Else
-                    mConnect.Run("DELETE FROM " & lTable & " WHERE IDREF = @p0", id)
-                    mConnect.Run("DELETE FROM GDOCUMENT WHERE ID = @p0", id)
-                End If
+                ' A document's view deletes from GDOCUMENT and L_X through its INSTEAD OF trigger.
+                mConnect.Run("DELETE FROM " & BaseName & " WHERE ID = @p0", row("ID"))
             End If
             mRows.RemoveAt(mPos)
             mNewRow = Nothing

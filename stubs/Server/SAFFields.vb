@@ -55,19 +55,21 @@ Namespace Server
             End Get
         End Property
 
+        ' The SQLite column type of each kind, in the order of FieldKind.
+        Private Shared ReadOnly SqlTypes As String() = {"INTEGER", "REAL", "TEXT", "DATETIME", "BIT", ""}
+
         ''' <summary>The SQLite column type of the field's kind.</summary>
         Public ReadOnly Property SqlType As String
             Get
-                Return {"INTEGER", "REAL", "TEXT", "DATETIME", "BIT", ""}(Kind)
+                Return SqlTypes(Kind)
             End Get
         End Property
 
         ''' <summary>A field from a column of a table or view, typed by the column's declared type.</summary>
         Public Shared Function FromColumn(name As String, sqlType As String) As SAFField
-            Dim kinds = {"INTEGER", "REAL", "TEXT", "DATETIME", "BIT"}
             Dim types = {SAFDataType.SAFDataType_I4, SAFDataType.SAFDataType_R8, SAFDataType.SAFDataType_STR, SAFDataType.atDateTime, SAFDataType.atBoolean}
-            Dim i = Array.IndexOf(kinds, sqlType.ToUpperInvariant())
-            Return New SAFField With {.Name = name, .FType = If(i < 0, SAFDataType.SAFDataType_STR, types(i))}
+            Dim i = Array.IndexOf(SqlTypes, sqlType.ToUpperInvariant())
+            Return New SAFField With {.Name = name, .FType = If(i < 0 OrElse i >= types.Length, SAFDataType.SAFDataType_STR, types(i))}
         End Function
     End Class
 
