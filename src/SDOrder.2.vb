@@ -284,7 +284,7 @@ Partial Public Class SDOrder
             ' This makes one summary row per article and store. SumLimit is the quantity that the
             ' DPInventoryB report run by this call gives. Service articles (type 'S') are left
             ' out.
-            mSAFConnect.ExecuteSQL("INSERT INTO " & sTmpTableName & " (IDGRArticle, IDDRStore, CurrentSum, SumLimit) SELECT R.IDGRArticle, R.IDDRStore, SUM((case when DR.IDDPInventoryB=" & lResID & " then R.ShippedQuantity else 0 end)), SUM((case when DR.IDDPInventoryB=" & lResID & " then DR.Quantity else 0 end)) FROM (SPShipmentRow R INNER JOIN GRArticle A ON A.ID=R.IDGRArticle) LEFT JOIN DPInventoryBRow DR ON R.IDGRArticle=DR.IDGRArticle AND R.IDDRStore=DR.IDDRStore WHERE R.IDSAFUser=" & lUserID & " AND A.ArticleType<>'S' GROUP BY R.IDGRArticle, R.IDDRStore", SQLExecuteEnum.SQLExecute)
+            mSAFConnect.ExecuteSQL("INSERT INTO " & sTmpTableName & " (IDGRArticle, IDDRStore, CurrentSum, SumLimit) SELECT R.IDGRArticle, R.IDDRStore, SUM((case when DR.IDDPInventoryB=" & lResID & " then R.ShippedQuantity else 0 end)), MAX((case when DR.IDDPInventoryB=" & lResID & " then DR.Quantity else 0 end)) FROM (SPShipmentRow R INNER JOIN GRArticle A ON A.ID=R.IDGRArticle) LEFT JOIN DPInventoryBRow DR ON R.IDGRArticle=DR.IDGRArticle AND R.IDDRStore=DR.IDDRStore WHERE R.IDSAFUser=" & lUserID & " AND A.ArticleType<>'S' GROUP BY R.IDGRArticle, R.IDDRStore", SQLExecuteEnum.SQLExecute)
             mSAFConnect.ExecuteSQL("CREATE INDEX IDGRArticle ON " & sTmpTableName & " (IDGRArticle)", SQLExecuteEnum.SQLCommitExecute)
             ' This gives each shipment row the reserve left after it and all rows with a lower or
             ' equal SortNo. For example, a limit of 10 and rows shipping 4, 5 and 3 give 6, 1 and

@@ -253,7 +253,7 @@ where S.IDSAFUser=" & UserID & " AND S.Description=N'" & sNotAcceptable & "'")
 			' One entry per article and store, with RecID NULL. SumLimit is the available stock,
 			' less booked quantities when booked orders are used.
 			mSAFConnect.ExecuteSQL("insert into " & tmpOrderItemIDs & " (IDGRArticle, IDDRStore, CurrentSum, SumLimit)
-select R.IDGRArticle, R.IDDRStore, sum(case when S.Q is null then 0 else R.ShippedQuantity end), sum(isnull(S.Q,0))
+select R.IDGRArticle, R.IDDRStore, sum(case when S.Q is null then 0 else R.ShippedQuantity end), max(isnull(S.Q,0))
 from SPShipmentRow R with (nolock)
 	inner join GRArticle A with (nolock) on A.ID=R.IDGRArticle
 	left join (select IDGRArticle, IDDRStore, sum(Quantity" & IIf(BookedOrder, "-BQuantity", "") & ") as Q

@@ -80,11 +80,13 @@ Public Class CombinedConsignmDTests
     End Sub
 
     <Fact>
-    Public Sub StockReserveShortfallLeavesTheRowsOut()
+    Public Sub StockReserveCountsTheStockOnceAndLeavesTheShortRowOut()
         t.UserOption("SDConsignmD", "CheckStockReserve", 1)
-        Combine("ID.1", Order(10))
+        t.Sql("INSERT INTO DCurBalanceStore (IDGRArticle, IDDRStore, Quantity) VALUES (1, 1, 20)")
+        Dim note = CInt(Combine("ID.1", Order(4), "ID.2", Order(18)).ParamsValue({"TargetID", "1"}))
         Assert.Equal({"Mes_ShipmentError: Mes_PassiveInStockBalance"}, callBack.Messages)
-        Assert.Equal(0L, Notes())
+        Assert.Equal(1L, Notes())
+        Same("4.0", t.Value("SELECT group_concat(Quantity) FROM DDStoreDRow WHERE IDDoc = @p0", note))
     End Sub
 
     <Fact>

@@ -63,24 +63,17 @@ Public Class SPShipmentTests
     End Sub
 
     <Fact>
-    Public Sub CheckShipmentMarksHeadersOkWhenStockSuffices()
+    Public Sub CheckShipmentCountsTheStockOnceAndFlagsOnlyTheShortHeader()
         t.UserOption("SDConsignmD", "CheckStockReserve", 1)
         t.Sql("INSERT INTO DCurBalanceStore (IDGRArticle, IDDRStore, Quantity) VALUES (1, 1, 30)")
+        Dim second = t.Add("SDOrder", "IDPartner", 1)
+        t.Add("SDOrderRow", "IDDoc", second, "IDSDOrder", second, "IDGRArticle", 1, "BaseQuantity", 10, "Quantity", 10, "Amount", 50)
+        t.Sql("INSERT INTO GDocRel (SessionID, IDPrevDoc, SortNo, PrevDocName, NextDocName) VALUES (555, @p0, 3, 'SDOrder', 'SDConsignmD')", second)
         Insert()
         t.Server.NewObject("SPShipment").Execute("CheckShipment", t.Params("CallBack", callBack))
-        Same("OK Err_OrderFinished", t.Value("SELECT group_concat(Description, ' ') FROM (SELECT * FROM SPShipment ORDER BY SortNo)"))
-        Same(6, t.Value("SELECT ReserveQuantity FROM SPShipmentRow"))
+        Same("OK Err_OrderFinished Mes_PassiveInStockBalance", t.Value("SELECT group_concat(Description, ' ') FROM (SELECT * FROM SPShipment ORDER BY SortNo)"))
+        Same("6.0 -4.0", t.Value("SELECT group_concat(ReserveQuantity, ' ') FROM (SELECT * FROM SPShipmentRow ORDER BY SortNo)"))
         Assert.Empty(callBack.Messages)
-    End Sub
-
-    <Fact>
-    Public Sub CheckShipmentFlagsAStockShortfall()
-        t.UserOption("SDConsignmD", "CheckStockReserve", 1)
-        t.Sql("INSERT INTO DCurBalanceStore (IDGRArticle, IDDRStore, Quantity) VALUES (1, 1, 10)")
-        Insert()
-        t.Server.NewObject("SPShipment").Execute("CheckShipment", t.Params())
-        Same("Mes_PassiveInStockBalance", t.Value("SELECT Description FROM SPShipment WHERE IDSDOrder = @p0", order))
-        Same(-14, t.Value("SELECT ReserveQuantity FROM SPShipmentRow"))
     End Sub
 
     <Fact>

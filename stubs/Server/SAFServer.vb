@@ -80,9 +80,11 @@ Namespace Server
         End Function
 
         ''' <summary>The class whose ProgId is name_NET.name (any case) with SAFConnect set; GDocument
-        ''' gives the GDocument stand-in; any other name a generic data object on that table or view.</summary>
+        ''' and DPInventoryB give their stand-ins; any other name a generic data object on that table
+        ''' or view.</summary>
         Public Function NewObject(name As String) As ISAFObject Implements ISAFServer.NewObject
             If name.Equals("GDocument", StringComparison.OrdinalIgnoreCase) Then Return New GDocument(Connect)
+            If name.Equals("DPInventoryB", StringComparison.OrdinalIgnoreCase) Then Return New DPInventoryB(Connect)
             Dim t As Type = Nothing
             If Classes().TryGetValue(name & "_NET." & name, t) Then
                 Dim obj = DirectCast(Activator.CreateInstance(t), ISAFObject)
@@ -132,6 +134,27 @@ Namespace Server
         Public Overrides Function Execute(name As String, Optional ByRef params As ISAFParams = Nothing, Optional pID As Integer = 0) As Object
             mConnect.Log("GDocument", name, pID, SAFParams.Text(params))
             Return If(name.Equals("DocUpdate", StringComparison.OrdinalIgnoreCase), CObj(True), Nothing)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Stand-in for the framework's DPInventoryB stock report, which belongs to another module and
+    ''' cannot be had. MakeReport fills DPInventoryBRow for the report record ID(1): one row per
+    ''' article of its GRArticleIDs list and store, with the stock summed from DCurBalanceStore.
+    ''' Every other command goes to the log.
+    ''' </summary>
+    Public Class DPInventoryB
+        Inherits SAFDataObject
+
+        Public Sub New(connect As SAFConnect)
+            MyBase.New(connect, "DPInventoryB")
+        End Sub
+
+        Public Overrides Function Execute(name As String, Optional ByRef params As ISAFParams = Nothing, Optional pID As Integer = 0) As Object
+            If Not name.Equals("MakeReport", StringComparison.OrdinalIgnoreCase) Then Return MyBase.Execute(name, params, pID)
+            mConnect.Run("INSERT INTO DPInventoryBRow (IDDPInventoryB, IDGRArticle, IDDRStore, Quantity) SELECT P.ID, B.IDGRArticle, B.IDDRStore, SUM(B.Quantity) FROM DCurBalanceStore B, DPInventoryB P " &
+                         "WHERE P.ID = @p0 AND B.IDGRArticle IN (SELECT value FROM json_each('[' || P.GRArticleIDs || ']')) GROUP BY B.IDGRArticle, B.IDDRStore", CInt(params.ParamsValue({"ID", "1"})))
+            Return True
         End Function
     End Class
 
