@@ -481,11 +481,11 @@ Namespace SAFTypeLibNET
         SAFStartProgress = 6
     End Enum
 
-    ''' <summary>Answers of the callback's MsgBox.</summary>
+    ''' <summary>Answers of the callback's MsgBox; the "No" names share one value.</summary>
     Public Enum SAFMsgBoxResult
         safNo = 1
-        SAFNoMsgBoxResult = 2
-        SAFYesMsgBoxResult = 3
+        SAFNoMsgBoxResult = 1
+        SAFYesMsgBoxResult = 2
     End Enum
 
     ''' <summary>Server attributes.</summary>

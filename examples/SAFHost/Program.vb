@@ -1,7 +1,8 @@
 ' The example host: it does the server's part for one verb per call on a database file.
 '   SAFHost <file> [--user N] [--debug-mode] [--answer yes|no] <verb> …
-'   structure                                 UpdateTableStruc on the twelve objects
-'   add <Object> [ID=n] F=V …                 AddNew (or record n), fields, IsValid, Update; prints the
+'   structure                                 UpdateTableStruc on the twelve objects, then records
+'                                             the date as LastStrucChange
+'   add <Object> [ID=n] [Filter=…] F=V …      AddNew (or record n), fields, IsValid, Update; prints the
 '                                             ID or the error
 '   exec <Object> <Command> [ID] [K=V …]      Execute; prints the result and the params after the call
 '   delete <Object> <ID>                      Delete
@@ -59,7 +60,8 @@ Module Program
         Return {text.Substring(0, eq), text.Substring(eq + 1)}
     End Function
 
-    ''' <summary>UpdateTableStruc in its two steps, as the server runs it.</summary>
+    ''' <summary>UpdateTableStruc in its two steps, then the date of this structure change, as the
+    ''' server runs and records it.</summary>
     Sub BuildStructure(server As SAFServer)
         For Each action In {"Update_Table", "Update_View"}
             For Each name In Objects
@@ -68,12 +70,17 @@ Module Program
                 server.NewObject(name).Execute("UpdateTableStruc", params)
             Next
         Next
+        server.Connect.Run("DELETE FROM SAFOption WHERE IDSAFUser = 0 AND Section = @p0 AND Name = @p1; INSERT INTO SAFOption (IDSAFUser, Section, Name, Value) VALUES (0, @p0, @p1, @p2)",
+                           "Database", "LastStrucChange", CInt(Date.Today.ToOADate()))
         Console.WriteLine("structure of " & Objects.Length & " objects")
     End Sub
 
-    ''' <summary>A first pair ID=n saves record n instead of a new one.</summary>
+    ''' <summary>A first pair ID=n saves record n instead of a new one. Filter=… loads only the
+    ''' records it names before the new one is added, as rows of one document are.</summary>
     Sub Add(server As SAFServer, name As String, fields As IEnumerable(Of String))
         Dim pairs = fields.Select(AddressOf Pair).ToList()
+        Dim filter = pairs.Find(Function(p) p(0) = "Filter")
+        pairs.Remove(filter)
         Dim obj As ISAFObject
         If pairs.Count > 0 AndAlso pairs(0)(0) = "ID" Then
             obj = server.InitObject(name, , "ID=" & CInt(pairs(0)(1)))
@@ -81,6 +88,7 @@ Module Program
             pairs.RemoveAt(0)
         Else
             obj = server.NewObject(name)
+            If filter IsNot Nothing Then obj.Filter = filter(1)
             obj.Init()
             obj.AddNew()
         End If
@@ -163,8 +171,7 @@ Public Class ConsoleCallback
 
     Public Function MsgBox(id As Integer, text As String, Optional style As SAFMsgBoxStyle = 0, Optional title As String = "", Optional helpFile As String = "", Optional helpContext As Integer = 0) As SAFMsgBoxResult Implements ISAFCallback.MsgBox
         Console.WriteLine("MsgBox: " & text & " -> " & If(mYes, "yes", "no"))
-        If mYes Then Return SAFMsgBoxResult.SAFYesMsgBoxResult
-        Return If((style And SAFMsgBoxStyle.safYesNo) <> 0, SAFMsgBoxResult.safNo, SAFMsgBoxResult.SAFNoMsgBoxResult)
+        Return If(mYes, SAFMsgBoxResult.SAFYesMsgBoxResult, SAFMsgBoxResult.SAFNoMsgBoxResult)
     End Function
 
     Public Function Notify(id As Integer, notification As enuSAFNotifies, text As String, value As Object) As Object Implements ISAFCallback.Notify

@@ -311,9 +311,7 @@ Namespace Server
             If row Is Nothing OrElse mReadOnly Then Return False
             ' The business object's rules are checked before anything is written.
             If mParent IsNot Nothing AndAlso Not mParent.IsValid Then Return False
-            For Each link In mLinks.Values.ToList()
-                If link IsNot Nothing AndAlso CBool(link.Attributes(ISAFObjectAttributeEnum.IsDirty)) Then link.Update()
-            Next
+            If Not LinksPass(Function(link) link.Update()) Then Return False
             Dim lTable = DocTable
             Dim id As Object = Nothing
             row.TryGetValue("ID", id)
@@ -373,11 +371,24 @@ Namespace Server
             Return True
         End Function
 
+        ''' <summary>True while the linked objects changed through a dotted name pass.</summary>
         Public ReadOnly Property IsValid As Boolean Implements ISAFObject.IsValid
             Get
-                Return True
+                Return LinksPass(Function(link) link.IsValid)
             End Get
         End Property
+
+        ''' <summary>Runs the check on each linked object that holds changes; the first one refused
+        ''' gives False, with that object's error text.</summary>
+        Private Function LinksPass(check As Func(Of ISAFObject, Boolean)) As Boolean
+            For Each link In mLinks.Values.ToList()
+                If link IsNot Nothing AndAlso CBool(link.Attributes(ISAFObjectAttributeEnum.IsDirty)) AndAlso Not check(link) Then
+                    mAttributes(ISAFObjectAttributeEnum.SAFErrorDescription) = link.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription)
+                    Return False
+                End If
+            Next
+            Return True
+        End Function
 
 #End Region
 
