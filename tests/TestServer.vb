@@ -17,13 +17,7 @@ Public Class TestServer
     End Sub
 
     Public Sub BuildStructure()
-        For Each action In {"Update_Table", "Update_View"}
-            For Each name In Objects
-                Dim params = Server.newISAFParams()
-                params.ParamsValue("Action") = action
-                Server.NewObject(name).Execute("UpdateTableStruc", params)
-            Next
-        Next
+        Server.UpdateStructure(Objects)
     End Sub
 
     Public ReadOnly Property Connect As SAFConnect

@@ -60,18 +60,8 @@ Module Program
         Return {text.Substring(0, eq), text.Substring(eq + 1)}
     End Function
 
-    ''' <summary>UpdateTableStruc in its two steps, then the date of this structure change, as the
-    ''' server runs and records it.</summary>
     Sub BuildStructure(server As SAFServer)
-        For Each action In {"Update_Table", "Update_View"}
-            For Each name In Objects
-                Dim params = server.newISAFParams()
-                params.ParamsValue("Action") = action
-                server.NewObject(name).Execute("UpdateTableStruc", params)
-            Next
-        Next
-        server.Connect.Run("DELETE FROM SAFOption WHERE IDSAFUser = 0 AND Section = @p0 AND Name = @p1; INSERT INTO SAFOption (IDSAFUser, Section, Name, Value) VALUES (0, @p0, @p1, @p2)",
-                           "Database", "LastStrucChange", CInt(Date.Today.ToOADate()))
+        server.UpdateStructure(Objects)
         Console.WriteLine("structure of " & Objects.Length & " objects")
     End Sub
 

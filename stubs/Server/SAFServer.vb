@@ -53,6 +53,20 @@ Namespace Server
             End Set
         End Property
 
+        ''' <summary>UpdateTableStruc on the objects in its two steps (Action Update_Table, then
+        ''' Update_View), then today's date serial as option Database/LastStrucChange.</summary>
+        Public Sub UpdateStructure(names As IEnumerable(Of String))
+            For Each action In {"Update_Table", "Update_View"}
+                For Each name In names
+                    Dim params = newISAFParams()
+                    params.ParamsValue("Action") = action
+                    NewObject(name).Execute("UpdateTableStruc", params)
+                Next
+            Next
+            Connect.Run("DELETE FROM SAFOption WHERE IDSAFUser = 0 AND Section = @p0 AND Name = @p1; INSERT INTO SAFOption (IDSAFUser, Section, Name, Value) VALUES (0, @p0, @p1, @p2)",
+                        "Database", "LastStrucChange", CInt(Date.Today.ToOADate()))
+        End Sub
+
         ''' <summary>Classes with a ProgId among the loaded assemblies and those in the application folder.</summary>
         Private Shared Function Classes() As Dictionary(Of String, Type)
             If mClasses IsNot Nothing Then Return mClasses
