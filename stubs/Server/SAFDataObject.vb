@@ -74,15 +74,17 @@ Namespace Server
             End Get
         End Property
 
-        Private Sub ClearLinks()
+        ''' <summary>Forgets the pending edit: the new row, the values before the edit, the changed
+        ''' names and the linked objects.</summary>
+        Private Sub EndEdit()
+            mNewRow = Nothing
+            mBefore = Nothing
+            mChanged.Clear()
             mLinks.Clear()
         End Sub
 
         Private Function Load() As Boolean
-            ClearLinks()
-            mNewRow = Nothing
-            mBefore = Nothing
-            mChanged.Clear()
+            EndEdit()
             mPos = 0
             If mQuery = "" Then
                 mRows = New List(Of Dictionary(Of String, Object))
@@ -239,7 +241,7 @@ Namespace Server
         Public Function AddNew() As Boolean Implements ISAFObject.AddNew
             If mReadOnly Then Return False
             Dim row As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-            mChanged.Clear()
+            EndEdit()
             For Each f As SAFField In mFields
                 If f.Name = "" OrElse f.IsLink Then Continue For
                 row(f.Name) = If(f.DefaultValue, {CObj(0), CObj(0), CObj(""), Nothing, CObj(False), Nothing}(f.Kind))
@@ -248,8 +250,6 @@ Namespace Server
             mRows.Add(row)
             mPos = mRows.Count - 1
             mNewRow = row
-            mBefore = Nothing
-            ClearLinks()
             Return True
         End Function
 
@@ -324,9 +324,7 @@ Namespace Server
                 ' A document's view writes GDOCUMENT and L_X through its INSTEAD OF trigger.
                 UpdateTable(BaseName, "ID", id, If(lTable Is Nothing, Changes(row), Changes(row, BaseName)))
             End If
-            mNewRow = Nothing
-            mBefore = Nothing
-            mChanged.Clear()
+            EndEdit()
             Dim saved = mConnect.Rows("SELECT * FROM " & BaseName & " WHERE ID = @p0", id)
             row.Clear()
             If saved.Count > 0 Then
@@ -349,10 +347,7 @@ Namespace Server
                     row(c.Key) = c.Value
                 Next
             End If
-            mNewRow = Nothing
-            mBefore = Nothing
-            mChanged.Clear()
-            ClearLinks()
+            EndEdit()
             Return True
         End Function
 
@@ -364,10 +359,7 @@ Namespace Server
                 mConnect.Run("DELETE FROM " & BaseName & " WHERE ID = @p0", row("ID"))
             End If
             mRows.RemoveAt(mPos)
-            mNewRow = Nothing
-            mBefore = Nothing
-            mChanged.Clear()
-            ClearLinks()
+            EndEdit()
             Return True
         End Function
 
@@ -413,7 +405,7 @@ Namespace Server
         End Property
 
         Private Function MoveTo(position As Integer) As Boolean
-            ClearLinks()
+            mLinks.Clear()
             mPos = Math.Max(-1, Math.Min(position, mRows.Count))
             Return Current IsNot Nothing
         End Function
