@@ -52,7 +52,7 @@ Namespace Server
                     sb.Append(ChrW(1)).Append(strings.Count - 1).Append(ChrW(2))
                     i = j + 1
                 ElseIf (c = "N"c OrElse c = "n"c) AndAlso i + 1 < sql.Length AndAlso sql(i + 1) = "'"c AndAlso
-                        (i = 0 OrElse Not (Char.IsLetterOrDigit(sql(i - 1)) OrElse sql(i - 1) = "_"c)) Then
+                        (i = 0 OrElse Not IsWordChar(sql(i - 1))) Then
                     i += 1
                 Else
                     sb.Append(c)
