@@ -175,9 +175,11 @@ Public Class SDInvoice
 
         Call OnDelete()
         ISAFObject_Delete = mData.Delete
+        ' A refused delete keeps the invoice, so its consignments and cash documents stay linked.
+        If Not ISAFObject_Delete Then Exit Function
 
-        ' From here on, errors are ignored. The two unlink statements run whether or not
-        ' mData.Delete returned True, and a failure in either does not change the result.
+        ' From here on, errors are ignored. A failure in either unlink statement does not change
+        ' the result.
         On Error Resume Next
 
         Call mSAFConnect.ExecuteSQL("UPDATE SDConsignmD SET IDSDInvoice = NULL WHERE IDSDInvoice = " & DocID)
@@ -759,7 +761,7 @@ ErrorHandler:
                             ' or before this payment date are also subtracted.
                             If mSAFConnect.GetUserOption(0, "SDInvoice", "CountFineExaction", 0) Then
                                 Dim tmp2 As ISAFObject
-                                tmp2 = mSAFConnect.Parent.InitObject("SELECT SUM(Amount) AS A, SUM(AmountBase) AS ABase, SUM(Amount) AS ARef FROM SDInvoiceRowPenalty WHERE IDSourceDoc=" & .Field("ID") & " AND EndPeriod<=" & SAFServFunctions.SQLDate(DocDate), , , , SAFRecordSetType.SAFOpenForwardOnlyRS)
+                                tmp2 = mSAFConnect.Parent.InitObject("SELECT SUM(Amount) AS A, SUM(AmountBase) AS ABase, SUM(AmountRef) AS ARef FROM SDInvoiceRowPenalty WHERE IDSourceDoc=" & .Field("ID") & " AND EndPeriod<=" & SAFServFunctions.SQLDate(DocDate), , , , SAFRecordSetType.SAFOpenForwardOnlyRS)
                                 If Not tmp2.EOF Then
                                     DueAmount = DueAmount - tmp.Field("Amount") - tmp.Field("DocPenalty") - tmp2.Field("A")
                                     DueAmountBase = DueAmountBase - tmp.Field("AmountBase") - tmp2.Field("ABase")

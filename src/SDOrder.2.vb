@@ -55,6 +55,7 @@ Partial Public Class SDOrder
         Dim sKey1 As String
         Dim bKey1 As Boolean
         Dim bKey As Boolean
+        Dim cRealDealDate As New Collection
 
         On Error GoTo Err_Init
         oCallBack = Nothing
@@ -257,7 +258,7 @@ Partial Public Class SDOrder
                             & If(lDRStore = 0, "NULL", CStr(lDRStore)) & ") else NULL end)", SQLExecuteEnum.SQLCommitExecute)
         End If
         If Not oCallBack Is Nothing Then
-            oCallBack.Notify(lUserID, enuSAFNotifies.SAFNProcessChg, "", Nothing)
+            oCallBack.Notify(1001, enuSAFNotifies.SAFNProcessChg, "", Nothing)
         End If
         sArticleIDs = ""
         If CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CheckStockReserve", 0, False)) <> 0 Or CStr(ParamsValue(pParams, "CheckStockReserve")) = "Yes" Then
@@ -412,9 +413,9 @@ Partial Public Class SDOrder
                 Else
                     sQueryIn = sQueryIn & "," & CStr(oRS.Field("IDGRTermPayment")) & " AS IDGRTermPayment"
                     If CInt(oRS.Field("PromptTime")) > 0 Then
-                        sQueryIn = sQueryIn & ", DATEADD('d'," & CStr(oRS.Field("PromptTime")) & "," & sKey1 & ") AS PromptDate"
+                        sQueryIn = sQueryIn & ", DATEADD(day," & CStr(oRS.Field("PromptTime")) & "," & sKey1 & ") AS PromptDate"
                         If bKey = True Then
-                            sQueryOut = sQueryOut & ", DATEADD('d'," & CStr(oRS.Field("PromptTime")) & "," & sKey1 & ")"
+                            sQueryOut = sQueryOut & ", DATEADD(day," & CStr(oRS.Field("PromptTime")) & "," & sKey1 & ")"
                         End If
                     Else
                         sQueryIn = sQueryIn & ", " & SQLDate(0, False, False) & " AS PromptDate"
@@ -507,6 +508,7 @@ Partial Public Class SDOrder
                     vRealDealDate = oRS1.Field("DocDate")
                 End If
                 .Update()
+                cRealDealDate.Add(vRealDealDate, CStr(.Field("ID")))
                 .Execute("EnableLogging", Nothing, 0)
                 oRS1.NextRec()
             End While
@@ -575,7 +577,7 @@ Partial Public Class SDOrder
                 ' Each note's goods rows are checked against stock per article and sender store.
                 ' The first negative balance skips the note through NoStock, and its marker date
                 ' then gets it deleted.
-                If sDealState <> "P" And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CheckStockReserve", 0, False)) <> 0 And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CreatePreReservation", 0, False)) = 0 Then
+                If sDealState1 <> "P" And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CheckStockReserve", 0, False)) <> 0 And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CreatePreReservation", 0, False)) = 0 Then
                     oRS2 = mSAFConnect.Parent.InitObject("SELECT R.IDGRArticle, R.IDSenderStore as StoreID, SUM(R.BaseQuantity) AS Q FROM DDStoreDRow R WHERE R.IDDoc=" & CStr(.Field("ID")) & " AND R.ArticleType=N'G' AND R.IDSenderStore IS NOT NULL GROUP BY R.IDGRArticle, R.IDSenderStore HAVING SUM(R.BaseQuantity)<>0", "", "", "", SAFRecordSetType.FastForwardOnly)
                     While oRS2.EOF = False
                         If CDbl(Round(CountStockBalance(mSAFConnect, CInt(oRS2.Field("IDGRArticle")), CInt(oRS2.Field("StoreID")), 0, False, False, False), 10)) < 0 Then
@@ -607,9 +609,8 @@ Partial Public Class SDOrder
                 sTxt = oDocX.Execute("GetExplanation", oParams1, 0)
                 oParams1 = Nothing
                 .Field("Explanation") = sTxt
-                ' vRealDealDate holds the value from the last grouped row read in the creation
-                ' loop.
-                .Field("DealDate") = vRealDealDate
+                ' The real date is the one kept for this note when the creation loop made it.
+                .Field("DealDate") = cRealDealDate(CStr(.Field("ID")))
                 .Update()
                 .Execute("EnableLogging", Nothing, 0)
                 oParams1 = mSAFConnect.Parent.newISAFParams
@@ -635,8 +636,9 @@ NoStock:
         ' ReturnID is the first order ID that was passed in.
         ParamsValue(pParams, "ReturnID") = ParamsValue(pParams, New String() {"ID", "1"})
         ' Setting SessionID to 0 makes the links permanent. Later runs count SessionID=0 rows to
-        ' see whether an order was already delivered.
-        mSAFConnect.ExecuteSQL("UPDATE GDocRel SET SessionID=0 WHERE SessionID=" & lSessionID, SQLExecuteEnum.SQLExecute)
+        ' see whether an order was already delivered, so only links to notes that were kept (no
+        ' longer marker-dated) become permanent.
+        mSAFConnect.ExecuteSQL("UPDATE GDocRel SET SessionID=0 WHERE SessionID=" & lSessionID & " AND IDNextDoc IN (SELECT ID FROM GDocument WHERE DealDate<>" & SQLDate(lSessionID, False, False) & ")", SQLExecuteEnum.SQLExecute)
         bCompleted = True
 ' Both success and failure reach this point. A failure with the error number below shows its own
 ' description.
@@ -655,12 +657,18 @@ Err_Init:
         If Trim(sTableName1) <> "" Then
             mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & sTableName1 & "', N'U') IS NOT NULL DROP TABLE " & sTableName1, SQLExecuteEnum.SQLExecute)
         End If
+        If Trim(sTmpTableName) <> "" Then
+            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & sTmpTableName & "', N'U') IS NOT NULL DROP TABLE " & sTmpTableName, SQLExecuteEnum.SQLExecute)
+        End If
         ' This removes every note still dated with the session marker. That covers notes skipped
-        ' through NoStock and all notes when an earlier step failed.
-        mSAFConnect.ExecuteSQL("DELETE FROM GDocument WHERE DealDate=" & SQLDate(lSessionID, False, False), SQLExecuteEnum.SQLExecute)
-        ' AND binds before OR, so this removes all rows with no IDPrevDoc, plus this session's
-        ' rows with no IDNextDoc.
-        mSAFConnect.ExecuteSQL("DELETE FROM GDocRel WHERE IDPrevDoc IS NULL OR IDNextDoc IS NULL AND SessionID=" & lSessionID, SQLExecuteEnum.SQLCommitExecute)
+        ' through NoStock and all notes when an earlier step failed. A run that stopped before
+        ' its session number was drawn (still 0) has nothing of its own to remove.
+        If lSessionID <> 0 Then
+            mSAFConnect.ExecuteSQL("DELETE FROM GDocument WHERE DealDate=" & SQLDate(lSessionID, False, False), SQLExecuteEnum.SQLExecute)
+            ' AND binds before OR, so this removes all rows with no IDPrevDoc, plus this session's
+            ' rows with no IDNextDoc.
+            mSAFConnect.ExecuteSQL("DELETE FROM GDocRel WHERE IDPrevDoc IS NULL OR IDNextDoc IS NULL AND SessionID=" & lSessionID, SQLExecuteEnum.SQLCommitExecute)
+        End If
         oRS1 = Nothing
         oDocumentX = Nothing
         oParams1 = Nothing

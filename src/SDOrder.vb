@@ -81,8 +81,10 @@ Partial Public Class SDOrder
 		' runs.
 		Call OnDelete()
 		ISAFObject_Delete = mData.Delete
+		' A refused delete keeps the order, so its deliveries and invoices stay linked.
+		If Not ISAFObject_Delete Then Exit Function
 		
-		' Failures while unlinking deliveries and invoices are ignored, whatever Delete returned.
+		' Failures while unlinking deliveries and invoices are ignored.
 		On Error Resume Next 
 		Call mSAFConnect.ExecuteSQL("UPDATE SDConsignmD SET IDSDOrder=NULL WHERE IDSDOrder=" & lID, SQLExecuteEnum.SQLExecuteDefault)
 		Call mSAFConnect.ExecuteSQL("UPDATE SDInvoice SET IDSDOrder=NULL WHERE IDSDOrder=" & lID, SQLExecuteEnum.SQLExecuteDefault)

@@ -57,6 +57,8 @@ Partial Public Class SDSupply
 1:      ID = mData.Field("ID")
 2:      OnDelete()
 3:      ISAFObject_Delete = mData.Delete
+        ' A refused delete keeps the supply, so the orders stay linked to it.
+        If Not ISAFObject_Delete Then Exit Function
         ' Errors while clearing order links are ignored, so the result is that of the delete
         ' alone.
         On Error Resume Next

@@ -60,7 +60,7 @@ Public Class SPShipment
 		If SAFServFunctions.ParamsValue(Params, "DirectShipment") Then
 			' Keeps this user's existing rows and points them at the headers just recreated above.
 			' Only top-level source rows (IDFirst NULL) get IDSPShipment.
-			mSAFConnect.ExecuteSQL("UPDATE SR SET IDDoc=S.ID, IDSPShipment=(case when R.IDFirst IS NULL then S.ID else NULL end) FROM SPShipmentRow SR, SPShipment S, " & SourceDoc & "Row R WHERE S.ID" & SourceDoc & "=R.IDDoc AND R.ID=SR.ID" & SourceDoc & "Row AND S.IDSAFUser=" & UserID & " AND SR.IDSAFUser=" & UserID)
+			mSAFConnect.ExecuteSQL("UPDATE SR SET IDDoc=S.ID, IDSPShipment=(case when R.IDFirst IS NULL then S.ID else NULL end) FROM SPShipmentRow SR, SPShipment S, " & SourceDocRow & " R WHERE S.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "=R.IDDoc AND R.ID=SR.ID" & SourceDocRow & " AND S.IDSAFUser=" & UserID & " AND SR.IDSAFUser=" & UserID)
 			mSAFConnect.ExecuteSQL("UPDATE SR SET IDDoc=S.ID, IDSPShipment=S.ID FROM SPShipmentRow SR, SPShipment S WHERE SR.IDSPShipment IS NULL AND S.IDSAFUser=" & UserID & " AND (SR.SourceIDFirst IS NULL OR SR.SourceIDFirst=SR.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "Row) AND SR.IDSAFUser=" & UserID, SQLExecuteEnum.SQLNoMessages)
 		ElseIf SAFServFunctions.ParamsValue(Params, "PartialShipment") Then
 			mSAFConnect.ExecuteSQL("DELETE FROM SPShipmentRow WHERE IDSAFUser=" & UserID)
@@ -161,12 +161,15 @@ where S.IDSAFUser=" & UserID & "
 		' CheckShipment from marking them OK. Quotes are doubled for the SQL literal.
 		mSAFConnect.ExecuteSQL("INSERT INTO SPShipment (IDSAFUser, ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & ", IDGRCompany, SortNo, Description) SELECT " & UserID & ", D.ID, D.IDPartner, REL.SortNo, '" & Replace(NoFinished, "'", "''") & "' FROM GDocument D, GDocRel REL WHERE REL.SessionID=" & SessionID & " AND D.ID=REL.IDPrevDoc AND D.DocState=N'F'")
 
+		InsertShipmentRows = True
+' Every failure ends here without raising an error: the function then returns Nothing and keeps the
+' error text for Attributes(safErrorDescription). The temporary table is dropped either way.
+SetError:
+		If Err.Number <> 0 Then mErrorDescription = Err.Description
+		On Error Resume Next
 		If Trim(tmpDocRows) <> "" Then
 			mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & tmpDocRows & "', N'U') IS NOT NULL DROP TABLE " & tmpDocRows, SQLExecuteEnum.SQLNoMessages)
 		End If
-' Every failure ends here without raising an error, and the function returns Nothing.
-SetError:
-		On Error Resume Next
 	End Function
 
 	''' <summary>
@@ -197,7 +200,7 @@ SetError:
 			' Exposure per customer with a nonzero CreditLimit is the total of invoices not in
 			' state 'F' minus their voucher amounts. Example: limit 1000, invoices 1500 and
 			' vouchers 400 give 1100, which is over the limit, so the headers are flagged.
-			mSAFConnect.ExecuteSQL("INSERT INTO " & tmpOrderItemIDs & " (IDGRCompany, SumLimit, CurrentSum) SELECT C.ID, C.CreditLimit, (SUM(I.TotalAmount)-SUM(ISNULL(R.DocAmount,0))) FROM (((SELECT DISTINCT IDGRCompany FROM SPShipment WHERE IDSAFUser=" & UserID & ") S INNER JOIN GRCompany C ON C.ID=S.IDGRCompany) INNER JOIN SDInvoice I ON S.IDGRCompany=I.IDPartner) LEFT JOIN VDVoucherRow R ON I.ID=R.IDSourceDoc WHERE C.CreditLimit IS NOT NULL AND C.CreditLimit<>0 AND I.DocState<>'F' GROUP BY C.ID, C.CreditLimit")
+			mSAFConnect.ExecuteSQL("INSERT INTO " & tmpOrderItemIDs & " (IDGRCompany, SumLimit, CurrentSum) SELECT C.ID, C.CreditLimit, (SUM(I.TotalAmount)-SUM(ISNULL(R.DocAmount,0))) FROM (((SELECT DISTINCT IDGRCompany FROM SPShipment WHERE IDSAFUser=" & UserID & ") S INNER JOIN GRCompany C ON C.ID=S.IDGRCompany) INNER JOIN SDInvoice I ON S.IDGRCompany=I.IDPartner) LEFT JOIN (SELECT IDSourceDoc, SUM(DocAmount) AS DocAmount FROM VDVoucherRow GROUP BY IDSourceDoc) R ON I.ID=R.IDSourceDoc WHERE C.CreditLimit IS NOT NULL AND C.CreditLimit<>0 AND I.DocState<>'F' GROUP BY C.ID, C.CreditLimit")
 			Dim sNotAcceptable As String = Replace(mSAFConnect.Parent.Translate("Mes_OutOfCreditLimit", SAFLanguageEnum.safLngNeutral, SAFLanguageEnum.safLanguage), "'", "''")
 			mSAFConnect.ExecuteSQL("UPDATE S SET Description='" & sNotAcceptable & "' FROM SPShipment S, " & tmpOrderItemIDs & " T WHERE S.IDSAFUser=" & UserID & " AND S.IDGRCompany=T.IDGRCompany AND T.CurrentSum>T.SumLimit")
 			Dim TestSPShipment As ISAFObject
@@ -208,7 +211,7 @@ SetError:
 				' headers keep the message.
 				If CallBack.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_OutOfCreditLimit", SAFLanguageEnum.safLngNeutral, SAFLanguageEnum.safLanguage) & "!" & vbCrLf & mSAFConnect.Parent.Translate("CreateConsignmD", SAFLanguageEnum.safLngNeutral, SAFLanguageEnum.safLanguage) & "?", SAFMsgBoxStyle.safYesNo) = SAFMsgBoxResult.safNo Then
 					mSAFConnect.ExecuteSQL("delete R
-from SPShipment S inner join SPShipmentRow R on S.ID=R.IDSPShipment
+from SPShipment S inner join SPShipmentRow R on S.ID=R.IDDoc
 where S.IDSAFUser=" & UserID & " AND S.Description=N'" & sNotAcceptable & "'")
 					GoTo SetError
 				End If

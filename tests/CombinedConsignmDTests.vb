@@ -49,6 +49,30 @@ Public Class CombinedConsignmDTests
     End Sub
 
     <Fact>
+    Public Sub EachNoteTakesTheDealDateOfItsOrdersAndThePromptDateOfTheTermCode()
+        t.Sql("INSERT INTO GRCompany (Code, Name) VALUES ('C2', 'Bolts')")
+        t.Sql("INSERT INTO GRTermPayment (Code) VALUES ('T30')")
+        t.Sql("INSERT INTO GRTermPaymentRow (IDGRTermPayment, PromptTime) VALUES (1, 30)")
+        Dim first = Order(10)
+        t.Sql("UPDATE GDocument SET DealDate = '2026-12-01 00:00:00'")
+        Dim second = t.Add("SDOrder", "IDPartner", 2, "DocDate", #12/2/2026#, "DealDate", #12/3/2026#, "IDDRStore", 1)
+        t.Add("SDOrderRow", "IDDoc", second, "IDSDOrder", second, "IDGRArticle", 1, "BaseQuantity", 5, "Quantity", 5, "Amount", 50, "IDDRStore", 1)
+        Combine("ID.1", first, "ID.2", second, "ODocDate", "FromSourceDoc", "OCountPDate", "T30")
+        Assert.Empty(callBack.Messages)
+        Same("1 2026-12-01 2026-12-31, 2 2026-12-03 2027-01-01", t.Value("SELECT group_concat(IDGRCompany || ' ' || date(DealDate) || ' ' || date(PromptDate), ', ') FROM (SELECT * FROM SDConsignmD ORDER BY ID)"))
+    End Sub
+
+    <Fact>
+    Public Sub CancelledDialogLeavesOtherDocumentsAndLinksAlone()
+        t.Sql("INSERT INTO GDocument (RefType, DealDate) VALUES ('SDConsignmD', '1899-12-30 00:00:00')")
+        t.Sql("INSERT INTO GDocRel (SessionID, IDPrevDoc, PrevDocName, NextDocName) VALUES (0, 1, 'SDOrder', 'SDInvoice')")
+        t.Server.NewObject("SDOrder").Execute("CreateCombinedConsignmD", t.Params("ID.1", Order(10), "CallBack", callBack))
+        Assert.Empty(callBack.Messages)
+        Same(1, t.Value("SELECT COUNT(*) FROM GDocument WHERE DealDate < '1900-01-01'"))
+        Same(1, t.Value("SELECT COUNT(*) FROM GDocRel"))
+    End Sub
+
+    <Fact>
     Public Sub MissingDocTypeOrSeriesGivesItsErrorAndNoNote()
         Dim id = Order(10)
         t.Sql("DELETE FROM SAFUserOption WHERE Name = 'GRDocSeries'")
@@ -68,6 +92,7 @@ Public Class CombinedConsignmDTests
         Assert.Equal(1L, Notes())
         Assert.False(params.Exists("TargetID"))
         Assert.Empty(callBack.Messages)
+        Same(1, t.Value("SELECT COUNT(*) FROM GDocRel WHERE SessionID = 0"))
     End Sub
 
     <Fact>
@@ -87,6 +112,19 @@ Public Class CombinedConsignmDTests
         Assert.Equal({"Mes_ShipmentError: Mes_PassiveInStockBalance"}, callBack.Messages)
         Assert.Equal(1L, Notes())
         Same("4.0", t.Value("SELECT group_concat(Quantity) FROM DDStoreDRow WHERE IDDoc = @p0", note))
+    End Sub
+
+    <Fact>
+    Public Sub APreReservedNoteIsNotCheckedAgainstTheStock()
+        t.UserOption("SDConsignmD", "CheckStockReserve", 1)
+        t.UserOption("SDConsignmD", "GRDocTypeP", 5)
+        t.UserOption("SDConsignmD", "GRDocSeriesP", 6)
+        t.Sql("INSERT INTO DCurBalanceStore (IDGRArticle, IDDRStore, Quantity) VALUES (1, 1, -2)")
+        Dim id = Order(3)
+        t.Sql("UPDATE SDOrderRow SET ArticleType = 'G', CompletionType = 'K'")
+        Combine("ID.1", id, "ODealState", "PreReserved")
+        Assert.Empty(callBack.Messages)
+        Same("P 5", t.Value("SELECT DealState || ' ' || IDGRDocType FROM SDConsignmD"))
     End Sub
 
     <Fact>

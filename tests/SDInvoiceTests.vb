@@ -192,6 +192,13 @@ Public Class SDInvoiceTests
         Dim plain = Balance(id)
         Assert.False(plain.Exists("DueAmount"))
         Assert.True(CBool(plain.ParamsValue("Result")))
+
+        ' With the fine exaction, each currency subtracts its own penalty amount.
+        t.UserOption("SDInvoice", "CountFineExaction", 1)
+        t.Sql("INSERT INTO SDInvoiceRowPenalty (IDSourceDoc, EndPeriod, Amount, AmountBase, AmountRef) VALUES (@p0, @p1, 50, 50, 20)", id, prompt.AddDays(5))
+        Dim fined = Balance(id, "ComputePenalty", True)
+        Same(-79, fined.ParamsValue("DueAmount"))
+        Same(-18.4, fined.ParamsValue("DueAmountRef"))
     End Sub
 
     <Fact>

@@ -47,6 +47,13 @@ Public Class SPShipmentTests
         Insert("DirectShipment", True)
         Assert.Equal("1:1:5.0:1.0:1", Worklist())
         Same(1, t.Value("SELECT COUNT(*) FROM SPShipmentRow WHERE IDSPShipment = IDDoc"))
+
+        ' A direct shipment from a DDOrder reads its rows from PDOrderRow.
+        t.Sql("CREATE TABLE PDOrderRow (ID INTEGER PRIMARY KEY, IDDoc INTEGER, IDFirst INTEGER, IDGRArticle INTEGER, IDGRUnit INTEGER)")
+        t.Sql("INSERT INTO PDOrderRow (IDDoc, IDGRArticle) VALUES (@p0, 1)", order)
+        t.Sql("UPDATE SPShipmentRow SET IDPDOrderRow = 1, IDSDOrderRow = NULL")
+        t.Server.NewObject("SPShipment").Execute("InsertShipmentRows", t.Params("SourceDoc", "DDOrder", "TargetDoc", "DDStoreD", "SessionID", 555, "DirectShipment", True))
+        Same(order, t.Value("SELECT S.IDPDOrder FROM SPShipmentRow R INNER JOIN SPShipment S ON S.ID = R.IDSPShipment"))
     End Sub
 
     <Fact>
@@ -79,8 +86,13 @@ Public Class SPShipmentTests
     <Fact>
     Public Sub CheckShipmentOfACustomerOverTheLimitAnsweredNoDropsItsRows()
         t.UserOption("SDConsignmD", "CheckCreditLimit", 1)
-        t.Add("SDInvoice", "IDPartner", 1, "TotalAmount", 1500)
+        Dim paid = t.Add("SDInvoice", "IDPartner", 1, "TotalAmount", 1500)
+        t.Sql("INSERT INTO VDVoucherRow (IDSourceDoc, DocAmount) VALUES (@p0, 300), (@p0, 300)", paid)
         Insert()
+        t.Server.NewObject("SPShipment").Execute("CheckShipment", t.Params("CallBack", callBack))
+        Assert.Empty(callBack.Messages)
+
+        t.Add("SDInvoice", "IDPartner", 1, "TotalAmount", 500)
         callBack.Answer = SAFMsgBoxResult.safNo
         t.Server.NewObject("SPShipment").Execute("CheckShipment", t.Params("CallBack", callBack))
         Assert.Single(callBack.Messages)

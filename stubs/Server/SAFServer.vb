@@ -31,8 +31,10 @@ Namespace Server
             End If
         End Sub
 
-        ''' <summary>DATEADD(day or 'd', n, date) for the given SQL.</summary>
+        ''' <summary>DATEADD(day, n, date) for the given SQL; the rewrite hands the keyword on as 'day'.
+        ''' A date part written as a string, e.g. 'd', is refused as SQL Server refuses it.</summary>
         Private Shared Function DateAdd(unit As String, n As Object, value As Object) As Object
+            If unit <> "day" Then Throw New ArgumentException("Invalid parameter 1 specified for dateadd: '" & unit & "'.")
             If n Is Nothing OrElse TypeOf n Is DBNull OrElse value Is Nothing OrElse TypeOf value Is DBNull Then Return DBNull.Value
             Dim d = Date.Parse(CStr(value), CultureInfo.InvariantCulture)
             Return d.AddDays(CDbl(n)).ToString(SAFDataObject.DateFormat, CultureInfo.InvariantCulture)
