@@ -5,7 +5,6 @@ Imports System
 Imports System.Runtime.InteropServices
 Imports Mellaria.SAF.ServFunctions
 Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFServFunctions.ISAFServices
 Imports Mellaria.SAF.SAFTypeLibNET
 
 
