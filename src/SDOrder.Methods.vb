@@ -11,25 +11,22 @@ Imports Mellaria.SAF.SAFTypeLibNET
 Partial Public Class SDOrder
     Implements ISAFObject
 
-    'local variable to hold the subclasses instance
-
     Public Function CreateDDProduction(ByRef pParams As ISAFParams) As Object
-        Dim o As ISAFObject
+        Dim mGD As ISAFObject
         Dim mCallBack As ISAFCallback
-        Dim vResult As Object = Nothing
 
         ' Production documents are created only when the server runs in debug or customizing mode.
         ' Or evaluates both attribute reads.
         If CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_Debug_Mode)) Or CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_CustomizeMD_Mode)) Then
 
-            o = mSAFConnect.Parent.NewObject("GDocument")
+            mGD = mSAFConnect.Parent.NewObject("GDocument")
 
             ' These keys are written into the caller's params object, so the caller sees SourceDoc
             ' and TargetDoc after the call.
             ParamsValue(pParams, "SourceDoc") = "SDOrder"
             ParamsValue(pParams, "TargetDoc") = "DDProduction"
-            o.Execute("CreateDocument", pParams, 0)
-            o = Nothing
+            mGD.Execute("CreateDocument", pParams, 0)
+            mGD = Nothing
         Else
             ' Without a CallBack entry the request ends silently, with no document and no notice.
             If pParams.Exists("CallBack") Then
@@ -40,23 +37,22 @@ Partial Public Class SDOrder
         End If
 
         ' Nothing is returned in every branch; the result of CreateDocument is not passed back.
-        Return vResult
+        Return Nothing
     End Function
 
     Public Function CreatePDOrder(ByRef pParams As ISAFParams) As Object
-        Dim o As ISAFObject
+        Dim mGD As ISAFObject
         Dim mCallBack As ISAFCallback
-        Dim vResult As Object = Nothing
 
         If CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_Debug_Mode)) Or CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_CustomizeMD_Mode)) Then
 
-            o = mSAFConnect.Parent.NewObject("GDocument")
+            mGD = mSAFConnect.Parent.NewObject("GDocument")
 
             ' Same source and target keys as for production, with PDOrder as target.
             ParamsValue(pParams, "SourceDoc") = "SDOrder"
             ParamsValue(pParams, "TargetDoc") = "PDOrder"
-            o.Execute("CreateDocument", pParams, 0)
-            o = Nothing
+            mGD.Execute("CreateDocument", pParams, 0)
+            mGD = Nothing
         Else
             If pParams.Exists("CallBack") Then
                 mCallBack = ParamsValue(pParams, "CallBack")
@@ -65,36 +61,34 @@ Partial Public Class SDOrder
             End If
         End If
 
-        Return vResult
+        Return Nothing
     End Function
 
     ''' <summary>
     ''' Unlike the create methods, currency changes are not limited to debug or customizing mode.
     ''' </summary>
     Public Function ChangeCurrency(ByRef pParams As ISAFParams) As Object
-        Dim o As ISAFObject
-        Dim vResult As Object = Nothing
+        Dim mGD As ISAFObject
 
-        o = mSAFConnect.Parent.NewObject("GDocument")
-        o.Execute("ChangeCurrency", pParams, 0)
-        o = Nothing
+        mGD = mSAFConnect.Parent.NewObject("GDocument")
+        mGD.Execute("ChangeCurrency", pParams, 0)
+        mGD = Nothing
 
-        Return vResult
+        Return Nothing
     End Function
 
     Public Function CreateMOOrder(ByRef pParams As ISAFParams) As Object
-        Dim o As ISAFObject
+        Dim mGD As ISAFObject
         Dim mCallBack As ISAFCallback
-        Dim vResult As Object = Nothing
 
         If CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_Debug_Mode)) Or CBool(mSAFConnect.Parent.Attributes(SAFServerAttributeEnum.SAF_CustomizeMD_Mode)) Then
 
-            o = mSAFConnect.Parent.NewObject("GDocument")
+            mGD = mSAFConnect.Parent.NewObject("GDocument")
 
             ParamsValue(pParams, "SourceDoc") = "SDOrder"
             ParamsValue(pParams, "TargetDoc") = "MOOrder"
-            o.Execute("CreateDocument", pParams, 0)
-            o = Nothing
+            mGD.Execute("CreateDocument", pParams, 0)
+            mGD = Nothing
         Else
             If pParams.Exists("CallBack") Then
                 mCallBack = ParamsValue(pParams, "CallBack")
@@ -103,7 +97,7 @@ Partial Public Class SDOrder
             End If
         End If
 
-        Return vResult
+        Return Nothing
     End Function
     ''' <summary>
     ''' If params is Nothing, a new set is created and returned to the caller through ByRef. pID is
