@@ -14,9 +14,8 @@ Partial Public Class SDOrder
         Dim lResult As Integer
         Dim sError As String = ""
         Dim oCallBack As ISAFCallback
-        Dim bCostByStore As Boolean
         Dim sDocDate As String
-        Dim sRealDocDate As String
+        Dim sReferenceNo As String
         Dim sDocNo As String
         Dim sSourceDocNo As String
         Dim sDealState As String
@@ -34,27 +33,23 @@ Partial Public Class SDOrder
         Dim lSessionID As Integer
         Dim sTxt As String
         Dim oRS As ISAFObject
-        Dim oRS1 As ISAFObject
-        Dim oRS2 As ISAFObject
+        Dim oNoteRS As ISAFObject
+        Dim oStockRS As ISAFObject
         Dim oParams1 As ISAFParams
-        Dim sDealState1 As String
-        Dim sTableName As String = ""
-        Dim sTableName1 As String = ""
+        Dim sDealStateCode As String
         Dim sTmpTableName As String
         Dim sQueryIn As String
         Dim sQueryOut As String
         Dim sJoin As String
         Dim sArticleIDs As String
-        Dim sDocStampName As String
+        Dim sMatchConditions As String
         Dim lResID As Integer
         Dim oResRS As ISAFObject
-        Dim sKeyWord As String
         Dim bCompleted As Boolean
         Dim lUserID As Integer
         Dim lDRStore As Integer
-        Dim sKey1 As String
-        Dim bKey1 As Boolean
-        Dim bKey As Boolean
+        Dim sNoteDate As String
+        Dim bNoteDateColumn As Boolean
         Dim cRealDealDate As New Collection
 
         On Error GoTo Err_Init
@@ -90,9 +85,9 @@ Partial Public Class SDOrder
             sSourceDocNo = UCase(CStr(mSAFConnect.GetUserOption(lUserID, "SDOrder.SDConsignmD", "DocNo", "Current", False)))
         End If
         If Len(ParamsValue(pParams, "ORefNo")) > 0 Then
-            sRealDocDate = ParamsValue(pParams, "ORefNo")
+            sReferenceNo = ParamsValue(pParams, "ORefNo")
         Else
-            sRealDocDate = UCase(CStr(mSAFConnect.GetUserOption(lUserID, "SDOrder.SDConsignmD", "ReferenceNo", "Current", False)))
+            sReferenceNo = UCase(CStr(mSAFConnect.GetUserOption(lUserID, "SDOrder.SDConsignmD", "ReferenceNo", "Current", False)))
         End If
         If Len(ParamsValue(pParams, "ODealState")) > 0 Then
             sDealState = ParamsValue(pParams, "ODealState")
@@ -114,15 +109,15 @@ Partial Public Class SDOrder
         Else
             vExchRate = UCase(CStr(mSAFConnect.GetUserOption(lUserID, "SDOrder.SDConsignmD", "ExchangeRate", "FromSourceDoc", False)))
         End If
-        Dim s(1) As String
-        s(0) = mSAFConnect.Parent.Translate("Count", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
-        s(1) = mSAFConnect.Parent.Translate("FromSourceDoc", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
+        Dim sPromptChoices(1) As String
+        sPromptChoices(0) = mSAFConnect.Parent.Translate("Count", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
+        sPromptChoices(1) = mSAFConnect.Parent.Translate("FromSourceDoc", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
         ' The payment term codes follow the two fixed choices in the PromptDate list.
         oTermPaymentX = mSAFConnect.Parent.InitObject("SELECT Code FROM GRTermPayment ORDER BY Code", "", "", "", SAFRecordSetType.Forward)
         While oTermPaymentX.EOF = False
             If CStr(oTermPaymentX.Field("Code")) <> "" Then
-                ReDim Preserve s(UBound(s) + 1)
-                s(UBound(s)) = oTermPaymentX.Field("Code")
+                ReDim Preserve sPromptChoices(UBound(sPromptChoices) + 1)
+                sPromptChoices(UBound(sPromptChoices)) = oTermPaymentX.Field("Code")
             End If
             oTermPaymentX.NextRec()
         End While
@@ -142,9 +137,9 @@ Partial Public Class SDOrder
             ParamsValue(oParams1, "DocNoValue") = ""
             ParamsValue(oParams1, New String() {"DocNoValue", "DefaultValue"}) = ""
             ParamsValue(oParams1, "ReferenceNo") = New Object() {"Current", "FromSourceDoc"}
-            ParamsValue(oParams1, New String() {"ReferenceNo", "DefaultValue"}) = sRealDocDate
+            ParamsValue(oParams1, New String() {"ReferenceNo", "DefaultValue"}) = sReferenceNo
             ParamsValue(oParams1, New String() {"ReferenceNo", "Translate"}) = True
-            ParamsValue(oParams1, "PromptDate") = s
+            ParamsValue(oParams1, "PromptDate") = sPromptChoices
             ParamsValue(oParams1, New String() {"PromptDate", "DefaultValue"}) = mSAFConnect.Parent.Translate(sPType, SAFLanguageEnum.Current, SAFLanguageEnum.Base)
             ParamsValue(oParams1, "DealState") = New Object() {"SDConsignmD", "PreReserved", "Reserved"}
             ParamsValue(oParams1, New String() {"DealState", "DefaultValue"}) = sDealState
@@ -165,7 +160,7 @@ Partial Public Class SDOrder
                 sDocDate = UCase(CStr(ParamsValue(oParams1, "DocDate")))
                 sSourceDocNo = UCase(CStr(ParamsValue(oParams1, "DocNo")))
                 sDocNo = ParamsValue(oParams1, "DocNoValue")
-                sRealDocDate = UCase(CStr(ParamsValue(oParams1, "ReferenceNo")))
+                sReferenceNo = UCase(CStr(ParamsValue(oParams1, "ReferenceNo")))
                 sPType = UCase(CStr(ParamsValue(oParams1, "PromptDate")))
                 ' A translated fixed choice is mapped back to its keyword. Anything else stays a
                 ' term code.
@@ -195,9 +190,7 @@ Partial Public Class SDOrder
         lSessionID = "9" & Format(Int(99999 * Rnd() + 1), "00000")
         lResult = 1
         If ParamsValue(pParams, "DirectShipment") Then
-            lResult = 3
-            ' A direct shipment uses this user's shipment rows not yet assigned, all with SortNo
-            ' 0. lResult 3 leaves bKey1 unset.
+            ' A direct shipment uses this user's shipment rows not yet assigned, all with SortNo 0.
             mSAFConnect.ExecuteSQL("UPDATE SPShipmentRow SET IDDoc=NULL, IDSPShipment=NULL WHERE IDSAFUser=" & lUserID, SQLExecuteEnum.SQLExecute)
             mSAFConnect.ExecuteSQL("DELETE FROM SPShipment WHERE IDSAFUser=" & lUserID, SQLExecuteEnum.SQLExecute)
             mSAFConnect.ExecuteSQL("INSERT INTO GDocRel (SessionID, IDPrevDoc, SortNo, PrevDocName, NextDocName) SELECT DISTINCT " & lSessionID & ", R.IDDoc, 0, 'SDOrder', 'SDConsignmD' FROM SDOrderRow R, SPShipmentRow S WHERE R.ID=S.IDSDOrderRow AND S.ShippedQuantity<>0 AND S.IDSPShipment IS NULL AND S.IDSAFUser=" & lUserID, SQLExecuteEnum.SQLExecute)
@@ -224,7 +217,6 @@ Partial Public Class SDOrder
                 End If
             Next
         End If
-        If lResult < 3 Then bKey1 = True
         If Not oCallBack Is Nothing Then
             oCallBack.Notify(1001, enuSAFNotifies.SAFNProcessChg, "", Nothing)
         End If
@@ -311,12 +303,11 @@ Partial Public Class SDOrder
             mSAFConnect.ExecuteSQL("UPDATE SPShipmentRow SET ReserveQuantity=ShippedQuantity WHERE IDSAFUser=" & lUserID, SQLExecuteEnum.SQLExecute)
         End If
         sQueryIn = ""
-        sKeyWord = ""
         sQueryOut = ""
-        sDocStampName = ""
-        sDealState1 = ""
+        sMatchConditions = ""
+        sDealStateCode = ""
         ' sQueryIn holds the selected note fields and sQueryOut the extra GROUP BY columns.
-        ' sDocStampName holds the conditions that later match orders to their note. A
+        ' sMatchConditions holds the conditions that later match orders to their note. A
         ' "FromSourceDoc" choice adds the field to all three, so orders that differ in it get
         ' separate notes. A fixed choice only selects a constant.
         sJoin = "((L_SDOrder LD INNER JOIN GDocument D ON LD.IDRef=D.ID) INNER JOIN GDocRel REL ON LD.IDRef=REL.IDPrevDoc) LEFT JOIN GRCompany C ON C.ID=D.IDPartner"
@@ -324,7 +315,7 @@ Partial Public Class SDOrder
         If sIsApproximated = "FromSourceDoc" Then
             sQueryIn = sQueryIn & ", D.IsApproximated AS IsApproximated"
             sQueryOut = sQueryOut & ", D.IsApproximated"
-            sDocStampName = sDocStampName & " AND D.IsApproximated=T.IsApproximated"
+            sMatchConditions = sMatchConditions & " AND D.IsApproximated=T.IsApproximated"
         ElseIf sIsApproximated = "Current" Then
             If mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "IsApproximated", 0, False) Then
                 sQueryIn = sQueryIn & ", 1 AS IsApproximated"
@@ -339,34 +330,34 @@ Partial Public Class SDOrder
         ElseIf sSourceDocNo = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.SourceDocNo AS SourceDocNo"
             sQueryOut = sQueryOut & ", D.SourceDocNo"
-            sDocStampName = sDocStampName & " AND D.SourceDocNo=T.SourceDocNo"
+            sMatchConditions = sMatchConditions & " AND D.SourceDocNo=T.SourceDocNo"
         Else
             sQueryIn = sQueryIn & ", '' AS SourceDocNo"
         End If
-        If sRealDocDate = "FROMSOURCEDOC" Then
+        If sReferenceNo = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.ReferenceNo AS ReferenceNo"
             sQueryOut = sQueryOut & ", D.ReferenceNo"
-            sDocStampName = sDocStampName & " AND D.ReferenceNo=T.ReferenceNo"
+            sMatchConditions = sMatchConditions & " AND D.ReferenceNo=T.ReferenceNo"
         Else
             sQueryIn = sQueryIn & ", '' AS ReferenceNo"
         End If
         If sDealState = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.DealState AS DealState"
             sQueryOut = sQueryOut & ", D.DealState"
-            sDocStampName = sDocStampName & " AND D.DealState=T.DealState"
+            sMatchConditions = sMatchConditions & " AND D.DealState=T.DealState"
         ElseIf sDealState = "PreReserved" Then
             sQueryIn = sQueryIn & ", 'P' AS DealState"
-            sDealState1 = "P"
+            sDealStateCode = "P"
         ElseIf sDealState = "Reserved" Then
             sQueryIn = sQueryIn & ", 'R' AS DealState"
-            sDealState1 = "R"
+            sDealStateCode = "R"
         Else
             sQueryIn = sQueryIn & ", '' AS DealState"
         End If
         If vExchRate = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.ExchangeRate AS ExchangeRate"
             sQueryOut = sQueryOut & ", D.ExchangeRate"
-            sDocStampName = sDocStampName & " AND D.ExchangeRate=T.ExchangeRate"
+            sMatchConditions = sMatchConditions & " AND D.ExchangeRate=T.ExchangeRate"
         Else
             sQueryIn = sQueryIn & ", 0 AS ExchangeRate"
         End If
@@ -374,35 +365,35 @@ Partial Public Class SDOrder
         ' Otherwise the fallback is today.
         If sDocDate = "" And vDocDate > #1/1/1900# Then
             sQueryIn = sQueryIn & ", " & SQLDate(vDocDate, False, False) & " AS DocDate, " & SQLDate(vDocDate, False, False) & " AS RealDealDate"
-            sKey1 = SQLDate(vDocDate, False, False)
+            sNoteDate = SQLDate(vDocDate, False, False)
         ElseIf sDocDate = "DELIVERYDATE" Then
             sQueryIn = sQueryIn & ", LD.DeliveryDate AS DocDate, LD.DeliveryDate AS RealDealDate"
             sQueryOut = sQueryOut & ", LD.DeliveryDate"
-            sDocStampName = sDocStampName & " AND LD.DeliveryDate=T.DocDate"
-            sKey1 = "LD.DeliveryDate"
-            bKey = True
+            sMatchConditions = sMatchConditions & " AND LD.DeliveryDate=T.DocDate"
+            sNoteDate = "LD.DeliveryDate"
+            bNoteDateColumn = True
         ElseIf sDocDate = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.DocDate AS DocDate, D.DealDate AS RealDealDate"
             sQueryOut = sQueryOut & ", D.DocDate, D.DealDate"
-            sDocStampName = sDocStampName & " AND D.DocDate=T.DocDate"
-            sKey1 = "D.DocDate"
-            bKey = True
+            sMatchConditions = sMatchConditions & " AND D.DocDate=T.DocDate"
+            sNoteDate = "D.DocDate"
+            bNoteDateColumn = True
         Else
             sQueryIn = sQueryIn & ", " & SQLDate(Today, False, False) & " AS DocDate, " & SQLDate(Today, False, False) & " AS RealDealDate"
-            sKey1 = SQLDate(Today, False, False)
+            sNoteDate = SQLDate(Today, False, False)
         End If
         If sPType = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.PromptDate AS PromptDate, LD.IDGRTermPayment AS IDGRTermPayment"
             sQueryOut = sQueryOut & ", D.PromptDate, LD.IDGRTermPayment"
-            sDocStampName = sDocStampName & " AND D.PromptDate=T.PromptDate AND (LD.IDGRTermPayment=LT.IDGRTermPayment OR (LD.IDGRTermPayment IS NULL AND LT.IDGRTermPayment IS NULL))"
+            sMatchConditions = sMatchConditions & " AND D.PromptDate=T.PromptDate AND (LD.IDGRTermPayment=LT.IDGRTermPayment OR (LD.IDGRTermPayment IS NULL AND LT.IDGRTermPayment IS NULL))"
         ElseIf sPType <> "" Then
             If sPType = "COUNT" Then
                 ' The prompt date is the note date plus the shortest PromptTime of the order's
                 ' payment term. Without term rows the 12/30/1899 base date stands for "no date".
-                ' sKey1 is either a date literal or the date column chosen above.
-                sQueryIn = sQueryIn & ", LD.IDGRTermPayment AS IDGRTermPayment, (case when PR.PromptTime is null then " & SQLDate(#12/30/1899#, False, False) & " else DATEADD(day,PR.PromptTime," & sKey1 & ") end) AS PromptDate"
+                ' sNoteDate is either a date literal or the date column chosen above.
+                sQueryIn = sQueryIn & ", LD.IDGRTermPayment AS IDGRTermPayment, (case when PR.PromptTime is null then " & SQLDate(#12/30/1899#, False, False) & " else DATEADD(day,PR.PromptTime," & sNoteDate & ") end) AS PromptDate"
                 sJoin = "((" & sJoin & ") LEFT JOIN GRTermPayment P ON P.ID=LD.IDGRTermPayment) LEFT JOIN (SELECT RR.IDGRTermPayment, MIN(RR.PromptTime) AS PromptTime FROM GRTermPaymentRow RR GROUP BY RR.IDGRTermPayment) PR ON P.ID=PR.IDGRTermPayment"
-                sQueryOut = sQueryOut & ", LD.IDGRTermPayment, (case when PR.PromptTime is null then " & SQLDate(#12/30/1899#, False, False) & " else DATEADD(day,PR.PromptTime," & sKey1 & ") end)"
+                sQueryOut = sQueryOut & ", LD.IDGRTermPayment, (case when PR.PromptTime is null then " & SQLDate(#12/30/1899#, False, False) & " else DATEADD(day,PR.PromptTime," & sNoteDate & ") end)"
             Else
                 ' Any other value is taken as a term payment code. An unknown code ends the run
                 ' with the general Err_CreateDoc message.
@@ -413,9 +404,9 @@ Partial Public Class SDOrder
                 Else
                     sQueryIn = sQueryIn & "," & CStr(oRS.Field("IDGRTermPayment")) & " AS IDGRTermPayment"
                     If CInt(oRS.Field("PromptTime")) > 0 Then
-                        sQueryIn = sQueryIn & ", DATEADD(day," & CStr(oRS.Field("PromptTime")) & "," & sKey1 & ") AS PromptDate"
-                        If bKey = True Then
-                            sQueryOut = sQueryOut & ", DATEADD(day," & CStr(oRS.Field("PromptTime")) & "," & sKey1 & ")"
+                        sQueryIn = sQueryIn & ", DATEADD(day," & CStr(oRS.Field("PromptTime")) & "," & sNoteDate & ") AS PromptDate"
+                        If bNoteDateColumn = True Then
+                            sQueryOut = sQueryOut & ", DATEADD(day," & CStr(oRS.Field("PromptTime")) & "," & sNoteDate & ")"
                         End If
                     Else
                         sQueryIn = sQueryIn & ", " & SQLDate(0, False, False) & " AS PromptDate"
@@ -427,40 +418,39 @@ Partial Public Class SDOrder
         If sEREmployee = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.IDEREmployee AS IDEREmployee"
             sQueryOut = sQueryOut & ", D.IDEREmployee"
-            sDocStampName = sDocStampName & " AND (D.IDEREmployee=T.IDEREmployee OR (D.IDEREmployee IS NULL AND T.IDEREmployee IS NULL))"
+            sMatchConditions = sMatchConditions & " AND (D.IDEREmployee=T.IDEREmployee OR (D.IDEREmployee IS NULL AND T.IDEREmployee IS NULL))"
         Else
             sQueryIn = sQueryIn & ", " & GetEmployeeID(mSAFConnect) & " AS IDEREmployee"
         End If
         If sWorker = "FROMSOURCEDOC" Then
             sQueryIn = sQueryIn & ", D.IDWorker AS IDWorker"
             sQueryOut = sQueryOut & ", D.IDWorker"
-            sDocStampName = sDocStampName & " AND (D.IDWorker=T.IDWorker OR (D.IDWorker IS NULL AND T.IDWorker IS NULL))"
+            sMatchConditions = sMatchConditions & " AND (D.IDWorker=T.IDWorker OR (D.IDWorker IS NULL AND T.IDWorker IS NULL))"
         Else
             sQueryIn = sQueryIn & ", " & GetEmployeeID(mSAFConnect) & " AS IDWorker"
         End If
         ' The option names carry the state suffix, e.g. "GRDocTypeP" for pre-reserved and
         ' "GRDocType" for the plain state.
-        lDocTypeID = mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "GRDocType" & sDealState1, 0, False)
-        lDocSeriesID = mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "GRDocSeries" & sDealState1, 0, False)
+        lDocTypeID = mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "GRDocType" & sDealStateCode, 0, False)
+        lDocSeriesID = mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "GRDocSeries" & sDealStateCode, 0, False)
         If lDocTypeID = 0 Then
-            sError = mSAFConnect.Parent.Translate("SDConsignmD" & sDealState1, SAFLanguageEnum.Current, SAFLanguageEnum.Base) & " - " & mSAFConnect.Parent.Translate("Err_DocTypeMissing", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
+            sError = mSAFConnect.Parent.Translate("SDConsignmD" & sDealStateCode, SAFLanguageEnum.Current, SAFLanguageEnum.Base) & " - " & mSAFConnect.Parent.Translate("Err_DocTypeMissing", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
             GoTo Err_Init
         ElseIf lDocSeriesID = 0 Then
-            sError = mSAFConnect.Parent.Translate("SDConsignmD" & sDealState1, SAFLanguageEnum.Current, SAFLanguageEnum.Base) & " - " & mSAFConnect.Parent.Translate("Err_DocSeriesMissing", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
+            sError = mSAFConnect.Parent.Translate("SDConsignmD" & sDealStateCode, SAFLanguageEnum.Current, SAFLanguageEnum.Base) & " - " & mSAFConnect.Parent.Translate("Err_DocSeriesMissing", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
             GoTo Err_Init
         End If
         ' Each result row becomes one note. Rows are grouped by store, partner and the chosen
         ' fields, and also by the order's DealDate.
-        oRS1 = mSAFConnect.Parent.InitObject("SELECT ISNULL(D.IDDRStore," & If(lDRStore = 0, "NULL", CStr(lDRStore)) & ") AS IDDRStore, D.IDPartner, C.Name AS PartnerName, C.LocationAddr AS PartnerAddr" _
+        oNoteRS = mSAFConnect.Parent.InitObject("SELECT ISNULL(D.IDDRStore," & If(lDRStore = 0, "NULL", CStr(lDRStore)) & ") AS IDDRStore, D.IDPartner, C.Name AS PartnerName, C.LocationAddr AS PartnerAddr" _
                             & sQueryIn _
                             & " FROM " _
                             & sJoin _
                             & " WHERE REL.SessionID=" & lSessionID _
-                            & sKeyWord _
                             & " GROUP BY D.DealDate, ISNULL(D.IDDRStore," & If(lDRStore = 0, "NULL", CStr(lDRStore)) _
                             & "), D.IDPartner, C.LocationAddr, C.Name" _
                             & sQueryOut, "", "", "", SAFRecordSetType.Forward)
-        If oRS1.EOF Then
+        If oNoteRS.EOF Then
             sError = mSAFConnect.Parent.Translate("Err_ExistsSDConsignmD", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
             GoTo Err_Init
         End If
@@ -470,10 +460,10 @@ Partial Public Class SDOrder
         End If
         oDocumentX = mSAFConnect.Parent.InitObject("SDConsignmD", "", "0=1", "", SAFRecordSetType.FastForwardOnly)
         With oDocumentX
-            While oRS1.EOF = False
+            While oNoteRS.EOF = False
                 ' A grouped row whose date is before 1900, e.g. one from a missing delivery date,
                 ' stops the whole run.
-                If CDate(oRS1.Field("DocDate")) < #1/1/1900# Then
+                If CDate(oNoteRS.Field("DocDate")) < #1/1/1900# Then
                     sError = mSAFConnect.Parent.Translate("Err_CreateDoc", SAFLanguageEnum.Current, SAFLanguageEnum.Base) & vbNewLine & mSAFConnect.Parent.Translate("Err_DocDateMissing", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
                     GoTo Err_Init
                 End If
@@ -486,34 +476,34 @@ Partial Public Class SDOrder
                 .Field("IDSAFUser") = lUserID
                 .Field("IDGRDocType") = lDocTypeID
                 .Field("IDGRDocSeries") = lDocSeriesID
-                .Field("IsApproximated") = oRS1.Field("IsApproximated")
-                .Field("SourceDocNo") = oRS1.Field("SourceDocNo")
-                .Field("ReferenceNo") = oRS1.Field("ReferenceNo")
-                .Field("DealState") = oRS1.Field("DealState")
-                .Field("ExchangeRate") = oRS1.Field("ExchangeRate")
-                .Field("DocDate") = oRS1.Field("DocDate")
-                .Field("PromptDate") = oRS1.Field("PromptDate")
-                .Field("IDGRTermPayment") = oRS1.Field("IDGRTermPayment")
-                .Field("IDEREmployee") = oRS1.Field("IDEREmployee")
-                .Field("IDWorker") = oRS1.Field("IDWorker")
-                .Field("IDDRStore") = oRS1.Field("IDDRStore")
-                .Field("IDGRCompany") = oRS1.Field("IDPartner")
-                .Field("CompanyName") = oRS1.Field("PartnerName")
-                .Field("CompanyAddr") = oRS1.Field("PartnerAddr")
-                .Field("PartnerName") = oRS1.Field("PartnerName")
-                .Field("PartnerAddr") = oRS1.Field("PartnerAddr")
+                .Field("IsApproximated") = oNoteRS.Field("IsApproximated")
+                .Field("SourceDocNo") = oNoteRS.Field("SourceDocNo")
+                .Field("ReferenceNo") = oNoteRS.Field("ReferenceNo")
+                .Field("DealState") = oNoteRS.Field("DealState")
+                .Field("ExchangeRate") = oNoteRS.Field("ExchangeRate")
+                .Field("DocDate") = oNoteRS.Field("DocDate")
+                .Field("PromptDate") = oNoteRS.Field("PromptDate")
+                .Field("IDGRTermPayment") = oNoteRS.Field("IDGRTermPayment")
+                .Field("IDEREmployee") = oNoteRS.Field("IDEREmployee")
+                .Field("IDWorker") = oNoteRS.Field("IDWorker")
+                .Field("IDDRStore") = oNoteRS.Field("IDDRStore")
+                .Field("IDGRCompany") = oNoteRS.Field("IDPartner")
+                .Field("CompanyName") = oNoteRS.Field("PartnerName")
+                .Field("CompanyAddr") = oNoteRS.Field("PartnerAddr")
+                .Field("PartnerName") = oNoteRS.Field("PartnerName")
+                .Field("PartnerAddr") = oNoteRS.Field("PartnerAddr")
                 If sDocDate = "FROMSOURCEDOC" Then
-                    vRealDealDate = oRS1.Field("RealDealDate")
+                    vRealDealDate = oNoteRS.Field("RealDealDate")
                 Else
-                    vRealDealDate = oRS1.Field("DocDate")
+                    vRealDealDate = oNoteRS.Field("DocDate")
                 End If
                 .Update()
                 cRealDealDate.Add(vRealDealDate, CStr(.Field("ID")))
                 .Execute("EnableLogging", Nothing, 0)
-                oRS1.NextRec()
+                oNoteRS.NextRec()
             End While
         End With
-        oRS1 = Nothing
+        oNoteRS = Nothing
         oDocumentX = Nothing
         If Not oCallBack Is Nothing Then
             oCallBack.Notify(1001, enuSAFNotifies.SAFNProcessChg, "", Nothing)
@@ -524,11 +514,10 @@ Partial Public Class SDOrder
         mSAFConnect.ExecuteSQL("UPDATE REL SET IDNextDoc=T.ID FROM L_SDOrder LD, GDocument D, L_SDConsignmD LT, GDocument T, GDocRel REL WHERE LD.IDRef=D.ID AND LT.IDRef=T.ID AND LD.IDRef=REL.IDPrevDoc AND REL.SessionID=" _
                             & lSessionID & " AND T.DealDate=" & SQLDate(lSessionID, False, False) & " AND NOT EXISTS(SELECT * FROM GDocRel Z WHERE Z.PrevTargetID=T.ID AND Z.SessionID=" _
                             & lSessionID & ") AND (D.IDPartner=T.IDGRCompany OR (D.IDPartner IS NULL AND T.IDGRCompany IS NULL))" _
-                            & sDocStampName, SQLExecuteEnum.SQLCommitExecute)
+                            & sMatchConditions, SQLExecuteEnum.SQLCommitExecute)
         If Not oCallBack Is Nothing Then
             oCallBack.Notify(1001, enuSAFNotifies.SAFNProcessChg, "", Nothing)
         End If
-        bCostByStore = mSAFConnect.GetOption(0, "CostCounting", "CostByStore", 0, False)
         ' These columns go to OrderedQuantity, Quantity, BaseQuantity, Amount and Cost. Quantity
         ' is the shipped base quantity divided by the unit Relation, e.g. 12/6 = 2, or by 1 when
         ' there is no unit. Amount is shared out by quantity, e.g. 4 of 10 for 250 gives 100. A
@@ -577,17 +566,17 @@ Partial Public Class SDOrder
                 ' Each note's goods rows are checked against stock per article and sender store.
                 ' The first negative balance skips the note through NoStock, and its marker date
                 ' then gets it deleted.
-                If sDealState1 <> "P" And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CheckStockReserve", 0, False)) <> 0 And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CreatePreReservation", 0, False)) = 0 Then
-                    oRS2 = mSAFConnect.Parent.InitObject("SELECT R.IDGRArticle, R.IDSenderStore as StoreID, SUM(R.BaseQuantity) AS Q FROM DDStoreDRow R WHERE R.IDDoc=" & CStr(.Field("ID")) & " AND R.ArticleType=N'G' AND R.IDSenderStore IS NOT NULL GROUP BY R.IDGRArticle, R.IDSenderStore HAVING SUM(R.BaseQuantity)<>0", "", "", "", SAFRecordSetType.FastForwardOnly)
-                    While oRS2.EOF = False
-                        If CDbl(Round(CountStockBalance(mSAFConnect, CInt(oRS2.Field("IDGRArticle")), CInt(oRS2.Field("StoreID")), 0, False, False, False), 10)) < 0 Then
-                            oRS2 = Nothing
+                If sDealStateCode <> "P" And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CheckStockReserve", 0, False)) <> 0 And CInt(mSAFConnect.GetUserOption(lUserID, "SDConsignmD", "CreatePreReservation", 0, False)) = 0 Then
+                    oStockRS = mSAFConnect.Parent.InitObject("SELECT R.IDGRArticle, R.IDSenderStore as StoreID, SUM(R.BaseQuantity) AS Q FROM DDStoreDRow R WHERE R.IDDoc=" & CStr(.Field("ID")) & " AND R.ArticleType=N'G' AND R.IDSenderStore IS NOT NULL GROUP BY R.IDGRArticle, R.IDSenderStore HAVING SUM(R.BaseQuantity)<>0", "", "", "", SAFRecordSetType.FastForwardOnly)
+                    While oStockRS.EOF = False
+                        If CDbl(Round(CountStockBalance(mSAFConnect, CInt(oStockRS.Field("IDGRArticle")), CInt(oStockRS.Field("StoreID")), 0, False, False, False), 10)) < 0 Then
+                            oStockRS = Nothing
                             sError = mSAFConnect.Parent.Translate("Mes_PassiveInStockBalance", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
                             ' The article and store list is built only when fewer than two orders
                             ' were passed.
                             If ParamsCount(pParams, "ID") < 2 Then
-                                oRS2 = mSAFConnect.Parent.InitObject("SELECT R.IDGRArticle, R.IDSenderStore as StoreID, SUM(R.BaseQuantity) AS Q, A.Code AS ArticleCode, S.Code AS StoreCode FROM DDStoreDRow R, GRArticle A, DRStore S WHERE R.IDDoc=" & CStr(.Field("ID")) & " AND R.ArticleType=N'G' AND R.IDSenderStore IS NOT NULL  AND R.IDGRArticle=A.ID AND R.IDSenderStore=S.ID GROUP BY R.IDGRArticle, R.IDSenderStore, A.Code, S.Code HAVING SUM(R.BaseQuantity)<>0", "", "", "", SAFRecordSetType.FastForwardOnly)
-                                With oRS2
+                                oStockRS = mSAFConnect.Parent.InitObject("SELECT R.IDGRArticle, R.IDSenderStore as StoreID, SUM(R.BaseQuantity) AS Q, A.Code AS ArticleCode, S.Code AS StoreCode FROM DDStoreDRow R, GRArticle A, DRStore S WHERE R.IDDoc=" & CStr(.Field("ID")) & " AND R.ArticleType=N'G' AND R.IDSenderStore IS NOT NULL  AND R.IDGRArticle=A.ID AND R.IDSenderStore=S.ID GROUP BY R.IDGRArticle, R.IDSenderStore, A.Code, S.Code HAVING SUM(R.BaseQuantity)<>0", "", "", "", SAFRecordSetType.FastForwardOnly)
+                                With oStockRS
                                     While .EOF = False
                                         If CDbl(Round(CountStockBalance(mSAFConnect, CInt(.Field("IDGRArticle")), CInt(.Field("StoreID")), 0, False, False, False), 10)) < 0 Then
                                             sNotEnoughStock = sNotEnoughStock & vbNewLine & mSAFConnect.Parent.Translate("GRArticle", SAFLanguageEnum.Current, SAFLanguageEnum.Base) & ": " & CStr(.Field("ArticleCode")) & "; " & mSAFConnect.Parent.Translate("DRStore", SAFLanguageEnum.Current, SAFLanguageEnum.Base) & ": " & CStr(.Field("StoreCode"))
@@ -599,9 +588,9 @@ Partial Public Class SDOrder
                             End If
                             GoTo NoStock
                         End If
-                        oRS2.NextRec()
+                        oStockRS.NextRec()
                     End While
-                    oRS2 = Nothing
+                    oStockRS = Nothing
                 End If
                 oParams1 = mSAFConnect.Parent.newISAFParams
                 ParamsValue(oParams1, "DocObj") = mSAFConnect.Parent.InitObject("SELECT DISTINCT IDPrevDoc AS ID FROM GDocRel WHERE IDNextDoc=" & CStr(.Field("ID")) & " AND SessionID=" & lSessionID, "", "", "", SAFRecordSetType.Forward)
@@ -651,12 +640,6 @@ Err_Init:
         If bCompleted = False And sError = "" Then
             sError = mSAFConnect.Parent.Translate("Err_CreateDoc", SAFLanguageEnum.Current, SAFLanguageEnum.Base)
         End If
-        If Trim(sTableName) <> "" Then
-            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & sTableName & "', N'U') IS NOT NULL DROP TABLE " & sTableName, SQLExecuteEnum.SQLExecute)
-        End If
-        If Trim(sTableName1) <> "" Then
-            mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & sTableName1 & "', N'U') IS NOT NULL DROP TABLE " & sTableName1, SQLExecuteEnum.SQLExecute)
-        End If
         If Trim(sTmpTableName) <> "" Then
             mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & sTmpTableName & "', N'U') IS NOT NULL DROP TABLE " & sTmpTableName, SQLExecuteEnum.SQLExecute)
         End If
@@ -669,7 +652,7 @@ Err_Init:
             ' rows with no IDNextDoc.
             mSAFConnect.ExecuteSQL("DELETE FROM GDocRel WHERE IDPrevDoc IS NULL OR IDNextDoc IS NULL AND SessionID=" & lSessionID, SQLExecuteEnum.SQLCommitExecute)
         End If
-        oRS1 = Nothing
+        oNoteRS = Nothing
         oDocumentX = Nothing
         oParams1 = Nothing
         oDocX = Nothing
