@@ -40,7 +40,6 @@ Public Class SDInvoiceRowPenalty
       ' one.
       If pID Then ParamsValue(params, "ID", "1") = pID
     End If
-    Dim nomeMetodo As String = name
 
     Execute = mData.Execute(name, params, 0)
   End Function
@@ -50,160 +49,160 @@ Public Class SDInvoiceRowPenalty
   ''' Defines the stored fields, their indexes and the two linked objects, then sets the base query.
   ''' </summary>
   Private Sub InitFields()
-    Dim F As SAFTypeLibNET.ISAFFields = mData.Fields
-    Dim Blank As SAFTypeLibNET.ISAFField
+    Dim fields As SAFTypeLibNET.ISAFFields = mData.Fields
+    Dim field As SAFTypeLibNET.ISAFField
 
     ' Clearing first means a repeated call rebuilds the list instead of adding duplicate fields.
-    F.Clear()
+    fields.Clear()
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "ID"
-      .FType = 4
+      .FType = SAFTypeLibNET.SAFDataType.SAFSingle
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFReadOnly) = True
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFClustered) = True
       .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFPrimary
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "SYS_FLAGS"
-      .FType = 3
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_I4
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFClustered) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "PENALTYPERCENT"
       .FType = SAFTypeLibNET.SAFDataType.SAFSingle
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "PAMOUNT"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "PAMOUNTBASE"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "PAMOUNTREF"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "INVPAMOUNT"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "INVPAMOUNTBASE"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "INVPAMOUNTREF"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "ENDPERIOD"
-      .FType = 8
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_STR
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "DUEAMOUNT"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "DUEAMOUNTBASE"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "DUEAMOUNTREF"
-      .FType = 5
+      .FType = SAFTypeLibNET.SAFDataType.SAFDataType_R8
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "DAYCOUNT"
       .FType = SAFTypeLibNET.SAFDataType.SAFLong
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "BEGINPERIOD"
       .FType = SAFTypeLibNET.SAFDataType.SAFDate
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "AMOUNT"
       .FType = SAFTypeLibNET.SAFDataType.SAFCurrency
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "AMOUNTBASE"
       .FType = SAFTypeLibNET.SAFDataType.SAFCurrency
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "AMOUNTREF"
       .FType = SAFTypeLibNET.SAFDataType.SAFCurrency
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "IDSDINVOICEROW"
       .FType = SAFTypeLibNET.SAFDataType.SAFLong
       ' The invoice-row and source-document keys are marked not empty, because the two linked
@@ -212,20 +211,20 @@ Public Class SDInvoiceRowPenalty
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
       .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFSecondary1
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "IDSOURCEDOC"
       .FType = SAFTypeLibNET.SAFDataType.SAFLong
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFNotEmpty) = True
       .Attributes(SAFTypeLibNET.ISAFFieldAttributeEnum.SAFProtected) = True
       .IndexType = SAFTypeLibNET.IndexTypeEnum.SAFSecondary1
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "SDINVOICEROW"
       .FType = SAFTypeLibNET.SAFDataType.SAFObject
       .LinkObject = "SDINVOICEROW"
@@ -238,10 +237,10 @@ Public Class SDInvoiceRowPenalty
         .Value = "IDSDINVOICEROW"
       End With
     End With
-    F.Add(Blank)
+    fields.Add(field)
     '
-    Blank = F.newField
-    With Blank
+    field = fields.newField
+    With field
       .Name = "SOURCEDOC"
       .FType = SAFTypeLibNET.SAFDataType.SAFObject
       .LinkObject = "SDINVOICE"
@@ -253,7 +252,7 @@ Public Class SDInvoiceRowPenalty
         .Value = "IDSOURCEDOC"
       End With
     End With
-    F.Add(Blank)
+    fields.Add(field)
 
     mData.Query = "SELECT * FROM SDINVOICEROWPENALTY"
 

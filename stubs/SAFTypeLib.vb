@@ -91,7 +91,7 @@ Namespace SAFTypeLibNET
         Function InputBox(id As Integer, params As ISAFParams, Optional style As SAFMsgBoxStyle = 0, Optional title As String = "") As Boolean
     End Interface
 
-    ''' <summary>Field types. The stand-in reads the kind from the range: 3 and 10-99 integer, 4, 5 and 100-199 real, 8 and 200-299 text, 300-399 date, 400-499 boolean, 500-599 link. 3, 4, 5 and 8 keep the variant type codes that SDInvoiceRowPenalty writes as numbers.</summary>
+    ''' <summary>Field types. The stand-in reads the kind from the range: 3 and 10-99 integer, 4, 5 and 100-199 real, 8 and 200-299 text, 300-399 date, 400-499 boolean, 500-599 link. 3, 4, 5 and 8 are the variant type codes of SAFDataType_I4, SAFSingle, SAFDataType_R8 and SAFDataType_STR.</summary>
     Public Enum SAFDataType
         SAFDataType_I4 = 3
         atInteger = 10
