@@ -405,7 +405,7 @@ Public Class SDInvoice
     Public Function ChangeDealState(ByRef Params As ISAFParams) As Object
         On Error GoTo ErrorHandler
         Dim curDoc As String
-        Dim lngDocs As Integer
+        Dim lngDocID As Integer
         Dim i As Integer
         Dim NextStep As Integer
         Dim bDoc As ISAFObject
@@ -431,10 +431,10 @@ Public Class SDInvoice
         End If
 
         For Each tmpParams In ParamsObject(Params, "ID")
-            lngDocs = ParamsValue(tmpParams, "")
+            lngDocID = ParamsValue(tmpParams, "")
             ' An ID of 0 is skipped but still counts towards progress.
-            If Not lngDocs = 0 Then
-                bDoc = mSAFConnect.Parent.InitObject(Me.SAFType, , "ID=" & lngDocs, , SAFRecordSetType.SAFFixedParamsQuerryRS)
+            If Not lngDocID = 0 Then
+                bDoc = mSAFConnect.Parent.InitObject(Me.SAFType, , "ID=" & lngDocID, , SAFRecordSetType.SAFFixedParamsQuerryRS)
                 If Not bDoc Is Nothing Then
                     With bDoc
                         If Not .EOF Then
@@ -722,7 +722,7 @@ ErrorHandler:
             ' reference amounts include the approximation difference and the rate difference, with
             ' the sign set by IsOutgo. Example: AmountBase 100, RateDiffLoss 2 and RateDiffProfit
             ' 0 give 102 when IsOutgo=0 and 98 when IsOutgo=1.
-            Dim tmp As ISAFObject = mSAFConnect.Parent.InitObject("SELECT V.DocDate AS DocDate, R.DocAmount AS Amount, (R.AmountBase+R.ApproxDifferenceBase+(case when R.IsOutgo=1 then (R.RateDiffProfit-R.RateDiffLoss) else (R.RateDiffLoss-R.RateDiffProfit) end)) AS AmountBase, (R.AmountRef+R.ApproxDifferenceRef+(case when R.IsOutgo=1 then (R.RateDiffProfitRef-R.RateDiffLossRef) else (R.RateDiffLossRef-R.RateDiffProfitRef) end)) AS AmountRef, R.DocPenalty, R.PAmount, R.PAmountBase, R.PAmountRef FROM VDVoucherRow R, VDVoucher V WHERE R.IDSourceDoc=" &
+            Dim tmpPayments As ISAFObject = mSAFConnect.Parent.InitObject("SELECT V.DocDate AS DocDate, R.DocAmount AS Amount, (R.AmountBase+R.ApproxDifferenceBase+(case when R.IsOutgo=1 then (R.RateDiffProfit-R.RateDiffLoss) else (R.RateDiffLoss-R.RateDiffProfit) end)) AS AmountBase, (R.AmountRef+R.ApproxDifferenceRef+(case when R.IsOutgo=1 then (R.RateDiffProfitRef-R.RateDiffLossRef) else (R.RateDiffLossRef-R.RateDiffProfitRef) end)) AS AmountRef, R.DocPenalty, R.PAmount, R.PAmountBase, R.PAmountRef FROM VDVoucherRow R, VDVoucher V WHERE R.IDSourceDoc=" &
                 .Field("ID") &
                                                                   " AND V.ID=R.IDVDVoucher AND V.DocState IN ('','F') ORDER BY V.DocDate", , , , SAFRecordSetType.SAFFixedParamsQuerryRS)
 
@@ -730,25 +730,25 @@ ErrorHandler:
             ' and nothing is added.
             If DueAmount < 0 Or DueAmountBase < 0 Or DueAmountRef < 0 Then
 
-                Do Until tmp.EOF
-                    DueAmount = DueAmount - tmp.Field("Amount")
-                    DueAmountBase = DueAmountBase - tmp.Field("AmountBase")
-                    DueAmountRef = DueAmountRef - tmp.Field("AmountRef")
-                    tmp.NextRec()
+                Do Until tmpPayments.EOF
+                    DueAmount = DueAmount - tmpPayments.Field("Amount")
+                    DueAmountBase = DueAmountBase - tmpPayments.Field("AmountBase")
+                    DueAmountRef = DueAmountRef - tmpPayments.Field("AmountRef")
+                    tmpPayments.NextRec()
                 Loop
             Else
                 ' With no payments, the penalty runs to today on the full amount and is not
                 ' rounded.
-                If tmp.EOF Then
+                If tmpPayments.EOF Then
                     LPen = ComputePenalty(DueAmount, Today, .Field("PromptDate"), .Field("PenaltyPercent"))
                     LPenBase = ComputePenalty(DueAmountBase, Today, .Field("PromptDate"), .Field("PenaltyPercent"))
                     LPenRef = ComputePenalty(DueAmountRef, Today, .Field("PromptDate"), .Field("PenaltyPercent"))
                 Else
-                    Do Until tmp.EOF
+                    Do Until tmpPayments.EOF
                         ' Once DueAmount reaches 0 or below, later payments take the plain branch
                         ' even when penalty counting is on.
                         If CBool(ParamsValue(Params, "ComputePenalty")) And DueAmount > 0 Then
-                            DocDate = tmp.Field("DocDate")
+                            DocDate = tmpPayments.Field("DocDate")
                             ' Example: total 1000 with payments of 400 and then 600. The first
                             ' penalty is on 1000 up to the first payment date and the second is on
                             ' 600 up to the second payment date, each rounded to 2 places.
@@ -760,29 +760,29 @@ ErrorHandler:
                             ' set, the invoice's SDInvoiceRowPenalty amounts whose period ends on
                             ' or before this payment date are also subtracted.
                             If mSAFConnect.GetUserOption(0, "SDInvoice", "CountFineExaction", 0) Then
-                                Dim tmp2 As ISAFObject
-                                tmp2 = mSAFConnect.Parent.InitObject("SELECT SUM(Amount) AS A, SUM(AmountBase) AS ABase, SUM(AmountRef) AS ARef FROM SDInvoiceRowPenalty WHERE IDSourceDoc=" & .Field("ID") & " AND EndPeriod<=" & SAFServFunctions.SQLDate(DocDate), , , , SAFRecordSetType.SAFOpenForwardOnlyRS)
-                                If Not tmp2.EOF Then
-                                    DueAmount = DueAmount - tmp.Field("Amount") - tmp.Field("DocPenalty") - tmp2.Field("A")
-                                    DueAmountBase = DueAmountBase - tmp.Field("AmountBase") - tmp2.Field("ABase")
-                                    DueAmountRef = DueAmountRef - tmp.Field("AmountRef") - tmp2.Field("ARef")
+                                Dim tmpPenalties As ISAFObject
+                                tmpPenalties = mSAFConnect.Parent.InitObject("SELECT SUM(Amount) AS A, SUM(AmountBase) AS ABase, SUM(AmountRef) AS ARef FROM SDInvoiceRowPenalty WHERE IDSourceDoc=" & .Field("ID") & " AND EndPeriod<=" & SAFServFunctions.SQLDate(DocDate), , , , SAFRecordSetType.SAFOpenForwardOnlyRS)
+                                If Not tmpPenalties.EOF Then
+                                    DueAmount = DueAmount - tmpPayments.Field("Amount") - tmpPayments.Field("DocPenalty") - tmpPenalties.Field("A")
+                                    DueAmountBase = DueAmountBase - tmpPayments.Field("AmountBase") - tmpPenalties.Field("ABase")
+                                    DueAmountRef = DueAmountRef - tmpPayments.Field("AmountRef") - tmpPenalties.Field("ARef")
                                 End If
-                                tmp2 = Nothing
+                                tmpPenalties = Nothing
                             Else
                                 ' In document currency a payment also removes its DocPenalty. The
                                 ' base and reference amounts do not.
-                                DueAmount = DueAmount - tmp.Field("Amount") - tmp.Field("DocPenalty")
-                                DueAmountBase = DueAmountBase - tmp.Field("AmountBase")
-                                DueAmountRef = DueAmountRef - tmp.Field("AmountRef")
+                                DueAmount = DueAmount - tmpPayments.Field("Amount") - tmpPayments.Field("DocPenalty")
+                                DueAmountBase = DueAmountBase - tmpPayments.Field("AmountBase")
+                                DueAmountRef = DueAmountRef - tmpPayments.Field("AmountRef")
                             End If
                         Else
-                            DueAmount = DueAmount - tmp.Field("Amount")
+                            DueAmount = DueAmount - tmpPayments.Field("Amount")
                             ' Without penalty counting, PAmountBase and PAmountRef are added back
                             ' after the payment is subtracted.
-                            DueAmountBase = DueAmountBase - tmp.Field("AmountBase") + tmp.Field("PAmountBase")
-                            DueAmountRef = DueAmountRef - tmp.Field("AmountRef") + tmp.Field("PAmountRef")
+                            DueAmountBase = DueAmountBase - tmpPayments.Field("AmountBase") + tmpPayments.Field("PAmountBase")
+                            DueAmountRef = DueAmountRef - tmpPayments.Field("AmountRef") + tmpPayments.Field("PAmountRef")
                         End If
-                        tmp.NextRec()
+                        tmpPayments.NextRec()
                     Loop
                 End If
                 ' Penalties are added to what remains due after all payments.
