@@ -95,18 +95,18 @@ Public Class SDOrderRow
     ''' and numbers can repeat.
     ''' </summary>
     Private Function ISAFObject_AddNew() As Boolean Implements ISAFObject.AddNew
-        Dim lastSortNo As Integer
+        Dim newSortNo As Integer
 
         With mData
             .LastRec()
 
             ' The next number is read from the last row before AddNew moves the cursor onto the
             ' new blank row. If the last row has SortNo 7, the new row gets 8.
-            lastSortNo = CInt(.Field("SortNo")) + 1
+            newSortNo = CInt(.Field("SortNo")) + 1
             ISAFObject_AddNew = .AddNew()
             ' SortNo is written even when AddNew returns False. The returned value is AddNew's
             ' result, not the success of this assignment.
-            .Field("SortNo") = lastSortNo
+            .Field("SortNo") = newSortNo
         End With
     End Function
 
@@ -1344,13 +1344,13 @@ Public Class SDOrderRow
                 ' ImpliedUpdate is set on mData before the linked object is written. This class
                 ' never resets it to False.
                 mData.let_Attributes(ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_ImpliedUpdate, True)
-                ' parentName holds the position of the first dot, not a name. For "GRARTICLE.NAME"
-                ' it is 10, so Left(pIndex, 9) gives "GRARTICLE" and Mid(pIndex, 11) gives "NAME".
-                Dim parentName As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
+                ' dotPos holds the position of the first dot. For "GRARTICLE.NAME" it is 10,
+                ' so Left(pIndex, 9) gives "GRARTICLE" and Mid(pIndex, 11) gives "NAME".
+                Dim dotPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                 ' The field before the dot must hold an ISAFObject. Any later dots stay in the
                 ' remaining name and are resolved by the linked object's own Field.
-                With CType(mData.Field(Left(pIndex, parentName - 1)), ISAFObject)
-                    .Field(Mid(pIndex, parentName + 1)) = value
+                With CType(mData.Field(Left(pIndex, dotPos - 1)), ISAFObject)
+                    .Field(Mid(pIndex, dotPos + 1)) = value
                 End With
             Else
                 mData.let_Field(pIndex, value)
@@ -1421,45 +1421,45 @@ Public Class SDOrderRow
 
                     ' A new params set describing this table's indexes is built on every read. The
                     ' names must stay in step with the IndexType settings in InitFields.
-                    Dim accessParams As ISAFParams = mSAFConnect.Parent.newISAFParams
+                    Dim indexParams As ISAFParams = mSAFConnect.Parent.newISAFParams
 
                     ' IDDoc is listed as the clustered key, although IDDOC has no IndexType of its
                     ' own in InitFields.
-                    SAFServFunctions.ParamsValue(accessParams, "Clustered") = "IDDoc"
+                    SAFServFunctions.ParamsValue(indexParams, "Clustered") = "IDDoc"
                     ' This index covers two fields, IDFirst then IDDRStore, in that order.
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDFirst_IDDRStore", "Field_1") = "IDFirst"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDFirst_IDDRStore", "Field_2") = "IDDRStore"
-                    SAFServFunctions.ParamsValue(accessParams, "Primary") = "ID"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDSDORDER", "Field_1") = "IDSDORDER"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDGRARTICLE", "Field_1") = "IDGRARTICLE"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDMRBOM", "Field_1") = "IDMRBOM"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDMRROUTE", "Field_1") = "IDMRROUTE"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDGRCOMPANY", "Field_1") = "IDGRCOMPANY"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDBRACCOUNT", "Field_1") = "IDBRACCOUNT"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDGRPROJECT", "Field_1") = "IDGRPROJECT"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDGRDEPARTMENT", "Field_1") = "IDGRDEPARTMENT"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDFIRST", "Field_1") = "IDFIRST"
-                    SAFServFunctions.ParamsValue(accessParams, "I_SDOrderRow_IDSDSUPPLYROW", "Field_1") = "IDSDSUPPLYROW"
-                    Return accessParams
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDFirst_IDDRStore", "Field_1") = "IDFirst"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDFirst_IDDRStore", "Field_2") = "IDDRStore"
+                    SAFServFunctions.ParamsValue(indexParams, "Primary") = "ID"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDSDORDER", "Field_1") = "IDSDORDER"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDGRARTICLE", "Field_1") = "IDGRARTICLE"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDMRBOM", "Field_1") = "IDMRBOM"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDMRROUTE", "Field_1") = "IDMRROUTE"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDGRCOMPANY", "Field_1") = "IDGRCOMPANY"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDBRACCOUNT", "Field_1") = "IDBRACCOUNT"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDGRPROJECT", "Field_1") = "IDGRPROJECT"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDGRDEPARTMENT", "Field_1") = "IDGRDEPARTMENT"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDFIRST", "Field_1") = "IDFIRST"
+                    SAFServFunctions.ParamsValue(indexParams, "I_SDOrderRow_IDSDSUPPLYROW", "Field_1") = "IDSDSUPPLYROW"
+                    Return indexParams
 
                 Case ISAFObjectAttributeEnum.ISAFObjectAttributeEnum_LinkedObjects
 
                     ' VB upper bounds are inclusive, so this array has 6 rows and 3 columns.
                     ' Column 0 is an object type, column 1 is the field in that type that points
                     ' at this row, and column 2 is a flag.
-                    Dim dHoja(5, 2)
+                    Dim linkedObjects(5, 2)
                     ' The two rows marked True are MOOrder and MOFillOrder. The other four are
                     ' marked False.
-                    dHoja(0, 0) = "MOOrder" : dHoja(0, 1) = "IDSDORDERROW" : dHoja(0, 2) = True
-                    dHoja(1, 0) = "MPReport" : dHoja(1, 1) = "IDSDORDERROW" : dHoja(1, 2) = False
+                    linkedObjects(0, 0) = "MOOrder" : linkedObjects(0, 1) = "IDSDORDERROW" : linkedObjects(0, 2) = True
+                    linkedObjects(1, 0) = "MPReport" : linkedObjects(1, 1) = "IDSDORDERROW" : linkedObjects(1, 2) = False
                     ' Rows of this same type point back here through IDFIRST, matching the NEXT
                     ' link in InitFields.
-                    dHoja(2, 0) = "SDOrderRow" : dHoja(2, 1) = "IDFIRST" : dHoja(2, 2) = False
-                    dHoja(3, 0) = "SPShipmentRow" : dHoja(3, 1) = "IDSDORDERROW" : dHoja(3, 2) = False
-                    dHoja(4, 0) = "DDStoreDRow" : dHoja(4, 1) = "IDSDORDERROW" : dHoja(4, 2) = False
-                    dHoja(5, 0) = "MOFillOrder" : dHoja(5, 1) = "IDSDORDERROW" : dHoja(5, 2) = True
+                    linkedObjects(2, 0) = "SDOrderRow" : linkedObjects(2, 1) = "IDFIRST" : linkedObjects(2, 2) = False
+                    linkedObjects(3, 0) = "SPShipmentRow" : linkedObjects(3, 1) = "IDSDORDERROW" : linkedObjects(3, 2) = False
+                    linkedObjects(4, 0) = "DDStoreDRow" : linkedObjects(4, 1) = "IDSDORDERROW" : linkedObjects(4, 2) = False
+                    linkedObjects(5, 0) = "MOFillOrder" : linkedObjects(5, 1) = "IDSDORDERROW" : linkedObjects(5, 2) = True
 
-                    Return dHoja
+                    Return linkedObjects
 
                 ' This is the text last stored by IsValid. IsValid writes it only on failure, so
                 ' read it after IsValid has returned False.

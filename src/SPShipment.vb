@@ -566,8 +566,8 @@ SetError:
 			Else
 				If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then 'is a property of an object
 					mData.let_Attributes(ISAFObjectAttributeEnum.safTargetSelf, True)
-					Dim r As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
-					CType(mData.Field(Left(pIndex, r - 1)), ISAFObject).Field(Mid(pIndex, r + 1)) = Value
+					Dim dotPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
+					CType(mData.Field(Left(pIndex, dotPos - 1)), ISAFObject).Field(Mid(pIndex, dotPos + 1)) = Value
 				Else
 					mData.let_Field(pIndex, Value)
 				End If
