@@ -89,9 +89,9 @@ Partial Public Class SDOrder
         End Get
     End Property
 
-    Private Property FieldsAccess(pIndex As String) As Object Implements ISAFObject.Field
+    Private Property FieldAccess(pIndex As String) As Object Implements ISAFObject.Field
         Get
-            FieldsAccess = mData.Field(pIndex)
+            FieldAccess = mData.Field(pIndex)
         End Get
         Set(value As Object)
             ' Object references other than strings are stored under the full pIndex. A dotted name
@@ -110,8 +110,8 @@ Partial Public Class SDOrder
                     Dim dotPos As Integer = InStr(1, pIndex, ".")
                     ' The field before the dot must hold an ISAFObject. Any other value fails the
                     ' cast, and Nothing fails on the next line.
-                    Dim obJ As ISAFObject = mData.Field(Left(pIndex, dotPos - 1))
-                    obJ.Field(Mid(pIndex, dotPos + 1)) = value
+                    Dim linkedObj As ISAFObject = mData.Field(Left(pIndex, dotPos - 1))
+                    linkedObj.Field(Mid(pIndex, dotPos + 1)) = value
                 Else
                     mData.Field(pIndex) = value
                 End If

@@ -1161,11 +1161,11 @@ Public Class SDSupplyRow
 		End Get
 	End Property
 	
-	Private Property IndexImplementation(ByVal pIndex As String) As Object Implements SAFTypeLibNET.ISAFObject.Field
+	Private Property FieldImplementation(ByVal pIndex As String) As Object Implements SAFTypeLibNET.ISAFObject.Field
 		Get
 			' The getter does not split names. Dotted names, such as the one read in IsValid, go
 			' to the data object unchanged.
-			IndexImplementation = mData.Field ( pIndex)
+			FieldImplementation = mData.Field ( pIndex)
 		End Get
 		Set(ByVal Value As Object)
 			' There are three paths. A non-string object is assigned as is, even when the name
