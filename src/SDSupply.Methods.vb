@@ -34,17 +34,17 @@ Partial Public Class SDSupply
         ' A missing or invalid DocObj leaves doc as Nothing instead of raising, and the record is
         ' then loaded by ID below.
         On Error Resume Next
-1:      doc = ParamsValue(pParams, "DocObj")
+        doc = ParamsValue(pParams, "DocObj")
 
         On Error GoTo 0
-2:      If doc Is Nothing Then
+        If doc Is Nothing Then
             'DocObj
-3:          ParamsValue(pParams, "DocObj") = mSAFConnect.Parent.InitObject(Me.ISAFObject_SAFType, "", "ID=" & CStr(ParamsValue(pParams, "ID", "1")), "", SAFRecordSetType.Dynaset)
-4:      End If
+            ParamsValue(pParams, "DocObj") = mSAFConnect.Parent.InitObject(Me.ISAFObject_SAFType, "", "ID=" & CStr(ParamsValue(pParams, "ID", "1")), "", SAFRecordSetType.Dynaset)
+        End If
 
-5:      doc = mSAFConnect.Parent.NewObject("GDocument")
-6:      doc.Execute("AfterUpdate", pParams, 0)
-7:      doc = Nothing
+        doc = mSAFConnect.Parent.NewObject("GDocument")
+        doc.Execute("AfterUpdate", pParams, 0)
+        doc = Nothing
 
     End Function
 

@@ -54,15 +54,15 @@ Partial Public Class SDSupply
 
     Private Function ISAFObject_Delete() As Boolean Implements ISAFObject.Delete
         Dim ID As Integer
-1:      ID = mData.Field("ID")
-2:      OnDelete()
-3:      ISAFObject_Delete = mData.Delete
+        ID = mData.Field("ID")
+        OnDelete()
+        ISAFObject_Delete = mData.Delete
         ' A refused delete keeps the supply, so the orders stay linked to it.
         If Not ISAFObject_Delete Then Exit Function
         ' Errors while clearing order links are ignored, so the result is that of the delete
         ' alone.
         On Error Resume Next
-4:      mSAFConnect.ExecuteSQL("UPDATE L_SDOrder SET IDSDSupply=NULL WHERE IDSDSupply=" & ID, SQLExecuteEnum.sqlDefault)
+        mSAFConnect.ExecuteSQL("UPDATE L_SDOrder SET IDSDSupply=NULL WHERE IDSDSupply=" & ID, SQLExecuteEnum.sqlDefault)
     End Function
 
 #End Region
