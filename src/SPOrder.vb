@@ -32,17 +32,17 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
     ''' The result reaches the caller as the ReturnID entry written into pParams.
     ''' </summary>
     Public Function AfterUpdate(ByRef pParams As Mellaria.SAF.SAFParamsTypeLib.ISAFParams) As Object
-        Dim retCodes As Mellaria.SAF.SAFTypeLibNET.ISAFObject
+        Dim reportRecord As Mellaria.SAF.SAFTypeLibNET.ISAFObject
         ' This loads a separate SPOrder instance through the connection's parent, filtered on the
         ' ID read from pParams. The value goes through CStr and is joined into the filter text, so
         ' its string form must be a valid ID.
-        retCodes = mSAFConnect.Parent.InitObject("SPOrder", , "ID=" & CStr(ParamsValue(pParams, "ID", "1")))
+        reportRecord = mSAFConnect.Parent.InitObject("SPOrder", , "ID=" & CStr(ParamsValue(pParams, "ID", "1")))
         ' ReturnID is written only when FillCodes returns True. Otherwise pParams is left without
         ' it.
-        If FillCodes(retCodes) Then
-            ParamsValue(pParams, "ReturnID") = retCodes.Field("ID")
+        If FillCodes(reportRecord) Then
+            ParamsValue(pParams, "ReturnID") = reportRecord.Field("ID")
         End If
-        retCodes = Nothing
+        reportRecord = Nothing
 
     End Function
 
@@ -794,18 +794,14 @@ Imports Mellaria.SAF.ServFunctions.SAFServFunctions
     End Function
 
     Function ISAFObject_AddNew() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.AddNew
-        Dim result As Boolean
-        result = mData.AddNew()
-        Return result
+        Return mData.AddNew()
     End Function
 
     Function ISAFObject_Update() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.Update
-        Dim result As Boolean
         ' CheckIDFields runs on mData before every save, so whatever it changes is in place when
         ' mData.Update writes the record.
         CheckIDFields(mData)
-        result = mData.Update()
-        Return result
+        Return mData.Update()
     End Function
 
     Function ISAFObject_CancelUpdate() As Boolean Implements Mellaria.SAF.SAFTypeLibNET.ISAFObject.CancelUpdate
