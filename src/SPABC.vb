@@ -41,24 +41,23 @@ Imports Mellaria.SAF.SAFParamsTypeLib
 
     Public Function AfterUpdate(ByRef pParams As ISAFParams) As Object
 
-        Dim mvarResult As Object = Nothing
-        Dim mSPABC As ISAFObject
+        Dim reportRecord As ISAFObject
 
         ' A separate volatile copy of this record type is opened, filtered by the ID taken from
         ' the parameters. The ID text is joined straight into the filter string.
-        mSPABC = mSAFConnect.Parent.InitObject(Me.ISAFObject_SAFType, , "ID=" & SAFServFunctions.ParamsValue(pParams, "ID", "1"), , SAFRecordSetType.saf_rs_Volatile)
+        reportRecord = mSAFConnect.Parent.InitObject(Me.ISAFObject_SAFType, , "ID=" & SAFServFunctions.ParamsValue(pParams, "ID", "1"), , SAFRecordSetType.saf_rs_Volatile)
         ' ReturnID is written only when FillCodes reports success. On failure the caller's
         ' parameters get no ReturnID.
-        If SAFServFunctions.FillCodes(mSPABC) Then
-            SAFServFunctions.ParamsValue(pParams, "ReturnID") = mSPABC("ID")
+        If SAFServFunctions.FillCodes(reportRecord) Then
+            SAFServFunctions.ParamsValue(pParams, "ReturnID") = reportRecord("ID")
         End If
 
         ' The reference to the second copy is dropped before returning, so only the caller's
         ' parameters keep its ID.
-        mSPABC = Nothing
+        reportRecord = Nothing
 
         ' This is always Nothing. The only output of AfterUpdate is ReturnID in pParams.
-        Return mvarResult
+        Return Nothing
 
     End Function
 
