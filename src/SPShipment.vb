@@ -69,7 +69,7 @@ Public Class SPShipment
 			' ShippedQuantity 4, and component Quantity 30, gives 4*30/10 = 12. A parent Quantity
 			' of 0 gives 0 instead of a division error. A StoreID of 0 leaves the store NULL when
 			' the row has none.
-			mSAFConnect.ExecuteSQL("INSERT INTO SPShipmentRow (IDDoc, IDSPShipment, ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "Row, SortNo, IDSAFUser, IDGRArticle, ShippedQuantity" & IIf(SourceDoc = "PDOrder", ", ShippedAmount", "") & ", SourceIDFirst, IDDRstore) SELECT S.ID, (case when R.IDFirst IS NULL then S.ID else NULL end), R.ID, S.SortNo, " & UserID & ", R.IDGRArticle, (case when R.IDFirst IS NULL then R.ShippedQuantity else ISNULL(R1.ShippedQuantity,0)*R.Quantity*(case when R1.Quantity=0 then 0 else 1/R1.Quantity end) end)" & IIf(SourceDoc = "PDOrder", ", (case when R.IDFirst IS NULL then R.ShippedAmount else R1.ShippedAmount end)", "") & ", ISNULL(R.IDFirst,R.ID), (case when R.CompletionType=N'' then ISNULL(R.IDDRStore," & IIf(StoreID = 0, "NULL", StoreID) & ") else NULL end) FROM (SPShipment S INNER JOIN " & SourceDocRow & " R ON S" & ".ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "=R.IDDoc) LEFT JOIN " & SourceDocRow & " R1 on R1.ID=R.IDFirst WHERE S.IDSAFUser=" & UserID & " AND (R.ShippedQuantity<>0 OR (R.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & " IS NULL AND EXISTS(SELECT * FROM " & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "Row X WHERE S.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "=X.IDDoc AND X.ID=R.IDFirst)))", SQLExecuteEnum.SQLNoMessages)
+			mSAFConnect.ExecuteSQL("INSERT INTO SPShipmentRow (IDDoc, IDSPShipment, ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "Row, SortNo, IDSAFUser, IDGRArticle, ShippedQuantity" & IIf(SourceDoc = "PDOrder", ", ShippedAmount", "") & ", SourceIDFirst, IDDRstore) SELECT S.ID, (case when R.IDFirst IS NULL then S.ID else NULL end), R.ID, S.SortNo, " & UserID & ", R.IDGRArticle, (case when R.IDFirst IS NULL then R.ShippedQuantity else ISNULL(R1.ShippedQuantity,0)*R.Quantity*(case when R1.Quantity=0 then 0 else 1/R1.Quantity end) end)" & IIf(SourceDoc = "PDOrder", ", (case when R.IDFirst IS NULL then R.ShippedAmount else R1.ShippedAmount end)", "") & ", ISNULL(R.IDFirst,R.ID), (case when R.CompletionType=N'' then ISNULL(R.IDDRStore," & IIf(StoreID = 0, "NULL", StoreID) & ") else NULL end) FROM (SPShipment S INNER JOIN " & SourceDocRow & " R ON S.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "=R.IDDoc) LEFT JOIN " & SourceDocRow & " R1 on R1.ID=R.IDFirst WHERE S.IDSAFUser=" & UserID & " AND (R.ShippedQuantity<>0 OR (R.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & " IS NULL AND EXISTS(SELECT * FROM " & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "Row X WHERE S.ID" & IIf(SourceDoc = "DDOrder", "PDOrder", SourceDoc) & "=X.IDDoc AND X.ID=R.IDFirst)))", SQLExecuteEnum.SQLNoMessages)
 		Else
 			Dim CheckExistsExpr As String
 			' Chooses which posted store rows count as already delivered. For production and
@@ -98,7 +98,7 @@ Public Class SPShipment
 
 		Randomize()
 		' Table name suffix between 1 and 100000.
-		tmpDocRows = "tmpDocRows_" & Int((100000 - 1 + 1) * Rnd() + 1)
+		tmpDocRows = "tmpDocRows_" & Int(100000 * Rnd() + 1)
 
 		mSAFConnect.ExecuteSQL("CREATE TABLE " & tmpDocRows & " (ID1 int, ID2 int, IDFirst int)")
 		' A component row (IDSPShipment NULL) gets as IDFirst the highest row ID in the same
@@ -187,11 +187,9 @@ SetError:
 		End If
 
 		Dim CustReserveStock As Boolean, CustProdBalance As Boolean, BookedOrder As Boolean, CheckArtType As String
-		Dim F As ISAFObject
-		Dim P As ISAFParams
 
 		Randomize()
-		tmpOrderItemIDs = "tmpSDOrderIDs_" & Int((100000 - 1 + 1) * Rnd() + 1)
+		tmpOrderItemIDs = "tmpSDOrderIDs_" & Int(100000 * Rnd() + 1)
 
 		mSAFConnect.ExecuteSQL("CREATE TABLE " & tmpOrderItemIDs & " (IsRow tinyint, RecID int, Description nvarchar(100), IDGRArticle int, IDDRStore int, IDGRCompany int, CurrentSum decimal(19,5), SumLimit decimal(19,5), Quantity decimal(19,5), Due decimal(19,5), DSum decimal(19,5), VSum decimal(19,5))", SQLExecuteEnum.SQLNoMessages)
 
@@ -203,9 +201,9 @@ SetError:
 			mSAFConnect.ExecuteSQL("INSERT INTO " & tmpOrderItemIDs & " (IDGRCompany, SumLimit, CurrentSum) SELECT C.ID, C.CreditLimit, (SUM(I.TotalAmount)-SUM(ISNULL(R.DocAmount,0))) FROM (((SELECT DISTINCT IDGRCompany FROM SPShipment WHERE IDSAFUser=" & UserID & ") S INNER JOIN GRCompany C ON C.ID=S.IDGRCompany) INNER JOIN SDInvoice I ON S.IDGRCompany=I.IDPartner) LEFT JOIN (SELECT IDSourceDoc, SUM(DocAmount) AS DocAmount FROM VDVoucherRow GROUP BY IDSourceDoc) R ON I.ID=R.IDSourceDoc WHERE C.CreditLimit IS NOT NULL AND C.CreditLimit<>0 AND I.DocState<>'F' GROUP BY C.ID, C.CreditLimit")
 			Dim sNotAcceptable As String = Replace(mSAFConnect.Parent.Translate("Mes_OutOfCreditLimit", SAFLanguageEnum.safLngNeutral, SAFLanguageEnum.safLanguage), "'", "''")
 			mSAFConnect.ExecuteSQL("UPDATE S SET Description='" & sNotAcceptable & "' FROM SPShipment S, " & tmpOrderItemIDs & " T WHERE S.IDSAFUser=" & UserID & " AND S.IDGRCompany=T.IDGRCompany AND T.CurrentSum>T.SumLimit")
-			Dim TestSPShipment As ISAFObject
-			TestSPShipment = mSAFConnect.Parent.InitObject("SELECT COUNT(*) AS C FROM SPShipment WHERE IDSAFUser=" & mSAFConnect.UserID & " AND Description='" & sNotAcceptable & "'")
-			If CInt(TestSPShipment.Field("C")) > 0 And Not CallBack Is Nothing Then
+			Dim OverLimitCount As ISAFObject
+			OverLimitCount = mSAFConnect.Parent.InitObject("SELECT COUNT(*) AS C FROM SPShipment WHERE IDSAFUser=" & mSAFConnect.UserID & " AND Description='" & sNotAcceptable & "'")
+			If CInt(OverLimitCount.Field("C")) > 0 And Not CallBack Is Nothing Then
 				' The question is asked only when a callback was passed. Answering No deletes the
 				' rows of the flagged headers and skips the stock check and the OK marking. The
 				' headers keep the message.
@@ -216,11 +214,11 @@ where S.IDSAFUser=" & UserID & " AND S.Description=N'" & sNotAcceptable & "'")
 					GoTo SetError
 				End If
 			End If
-			TestSPShipment = Nothing
+			OverLimitCount = Nothing
 		End If
 
 		Dim sIDGRArticle As String
-		Dim T As ISAFObject
+		Dim Articles As ISAFObject
 		sIDGRArticle = ""
 		CheckArtType = ""
 
@@ -246,12 +244,12 @@ where S.IDSAFUser=" & UserID & " AND S.Description=N'" & sNotAcceptable & "'")
 			If CheckArtType = "" Then
 				CheckArtType = " AND A.ArticleType<>'S'"
 			End If
-			T = mSAFConnect.Parent.InitObject("SELECT DISTINCT R.IDGRArticle AS IDGRArticle FROM SPShipment S INNER JOIN SPShipmentRow R ON S.ID=R.IDDoc WHERE S.IDSAFUser=" & UserID, , , , SAFRecordSetType.safForwardOnlyReadOnly)
-			While Not T.EOF
-				sIDGRArticle = sIDGRArticle & IIf(sIDGRArticle = "", "", ", ") & CStr(T.Field("IDGRArticle"))
-				T.NextRec()
+			Articles = mSAFConnect.Parent.InitObject("SELECT DISTINCT R.IDGRArticle AS IDGRArticle FROM SPShipment S INNER JOIN SPShipmentRow R ON S.ID=R.IDDoc WHERE S.IDSAFUser=" & UserID, , , , SAFRecordSetType.safForwardOnlyReadOnly)
+			While Not Articles.EOF
+				sIDGRArticle = sIDGRArticle & IIf(sIDGRArticle = "", "", ", ") & CStr(Articles.Field("IDGRArticle"))
+				Articles.NextRec()
 			End While
-			T = Nothing
+			Articles = Nothing
 
 			' One entry per article and store, with RecID NULL. SumLimit is the available stock,
 			' less booked quantities when booked orders are used.
@@ -296,9 +294,7 @@ SetError:
 		If Trim(tmpOrderItemIDs) <> "" Then
 			mSAFConnect.ExecuteSQL("IF OBJECT_ID (N'" & tmpOrderItemIDs & "', N'U') IS NOT NULL DROP TABLE " & tmpOrderItemIDs, SQLExecuteEnum.SQLNoMessages)
 		End If
-		T = Nothing
-		F = Nothing
-		P = Nothing
+		Articles = Nothing
 	End Function
 
 	Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
