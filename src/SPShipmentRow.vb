@@ -528,8 +528,8 @@ Public Class SPShipmentRow
 				mData.let_Attributes(ISAFObjectAttributeEnum.CascadeChanges, True)
 				Dim propertyPos As Integer = InStr(1, pIndex, ".")
 				' If the prefix yields Nothing, the next line throws NullReferenceException.
-				Dim o As ISAFObject = mData.Field(Left(pIndex, propertyPos - 1))
-				o.Field(Mid(pIndex, propertyPos + 1)) = Value
+				Dim linkedObj As ISAFObject = mData.Field(Left(pIndex, propertyPos - 1))
+				linkedObj.Field(Mid(pIndex, propertyPos + 1)) = Value
 			Else
 				mData.let_Field(pIndex, Value)
 			End If
@@ -577,9 +577,9 @@ Public Class SPShipmentRow
 
 	Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
 		Get
-			Dim sv As Boolean
-			sv = mData.IsValid
-			If Not sv Then
+			Dim lValid As Boolean
+			lValid = mData.IsValid
+			If Not lValid Then
 				' The engine's error text is copied here because ErrorDescription is answered from
 				' mErrorDescription, not from the engine. A later valid check does not overwrite
 				' it.
@@ -588,7 +588,7 @@ Public Class SPShipmentRow
 			ElseIf mData.EOF Then
 				ISAFObject_IsValid = True
 			Else
-				ISAFObject_IsValid = sv
+				ISAFObject_IsValid = lValid
 			End If
 		End Get
     End Property
@@ -613,35 +613,35 @@ Public Class SPShipmentRow
                          ' Index hints for the table: clustered on IDSPShipment, primary key on
                          ' ID, and one single-field index per Linking field from InitFields. A new
                          ' params object is built on every read.
-                         Dim theParamsObject As SAFParamsTypeLib.ISAFParams
-                         theParamsObject = mSAFConnect.Parent.newISAFParams
+                         Dim indexParams As SAFParamsTypeLib.ISAFParams
+                         indexParams = mSAFConnect.Parent.newISAFParams
                          ' The clustered key is the owning shipment's ID, not the row's own ID.
-                         SAFServFunctions.ParamsValue(theParamsObject, "Clustered") = "IDSPShipment"
-                         SAFServFunctions.ParamsValue(theParamsObject, "Primary") = "ID"
+                         SAFServFunctions.ParamsValue(indexParams, "Clustered") = "IDSPShipment"
+                         SAFServFunctions.ParamsValue(indexParams, "Primary") = "ID"
                          ' Each index is named I_SPShipmentRow_<field>. Its only column goes under
                          ' the Field_1 key.
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_SOURCEIDFIRST", "Field_1") = "SOURCEIDFIRST"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_SORTNO", "Field_1") = "SORTNO"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_IDPDORDERROW", "Field_1") = "IDPDORDERROW"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_IDSDORDERROW", "Field_1") = "IDSDORDERROW"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_IDGRARTICLE", "Field_1") = "IDGRARTICLE"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_IDGRARTCOMPLETIONROW", "Field_1") = "IDGRARTCOMPLETIONROW"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_IDFIRST", "Field_1") = "IDFIRST"
-                         SAFServFunctions.ParamsValue(theParamsObject, "I_SPShipmentRow_IDDOC", "Field_1") = "IDDOC"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_SOURCEIDFIRST", "Field_1") = "SOURCEIDFIRST"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_SORTNO", "Field_1") = "SORTNO"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_IDPDORDERROW", "Field_1") = "IDPDORDERROW"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_IDSDORDERROW", "Field_1") = "IDSDORDERROW"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_IDGRARTICLE", "Field_1") = "IDGRARTICLE"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_IDGRARTCOMPLETIONROW", "Field_1") = "IDGRARTCOMPLETIONROW"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_IDFIRST", "Field_1") = "IDFIRST"
+                         SAFServFunctions.ParamsValue(indexParams, "I_SPShipmentRow_IDDOC", "Field_1") = "IDDOC"
 
-                         ISAFObject_Attributes = theParamsObject
+                         ISAFObject_Attributes = indexParams
 
 
                     Case ISAFObjectAttributeEnum.InsertRelatedRecord
                          ' Bounds (0, 2) give one row of three columns: object type, field name
                          ' and a Boolean flag.
-                         Dim temp(0, 2) As Object
-                         temp(0, 0) = "SPShipmentRow"
+                         Dim linkedObjects(0, 2) As Object
+                         linkedObjects(0, 0) = "SPShipmentRow"
                          ' This uses the same IDFIRST field that the NEXT and FIRST links are
                          ' built on.
-                         temp(0, 1) = "IDFIRST"
-                         temp(0, 2) = False
-                         ISAFObject_Attributes = temp
+                         linkedObjects(0, 1) = "IDFIRST"
+                         linkedObjects(0, 2) = False
+                         ISAFObject_Attributes = linkedObjects
                     Case ISAFObjectAttributeEnum.ErrorDescription
                          ISAFObject_Attributes = mErrorDescription
                     Case ISAFObjectAttributeEnum.ErrorNumber
