@@ -1,7 +1,7 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Xunit
 
-' Job 7: combined delivery notes from several orders.
+' Combined delivery notes from several orders.
 Public Class CombinedConsignmDTests
 
     Private ReadOnly t As New TestServer()

@@ -2,7 +2,7 @@ Imports Mellaria.SAF.SAFTypeLibNET
 Imports Mellaria.SAF.SAFParamsTypeLib
 Imports Xunit
 
-' Jobs 1 and 2: the structure of every business object, and records through a class.
+' The structure of every business object, and records through a class.
 Public Class RecordsTests
 
     <Fact>

@@ -1,6 +1,6 @@
 Imports Xunit
 
-' Job 25: the report parameter records.
+' The report parameter records.
 Public Class ReportRecordsTests
 
     Private ReadOnly t As New TestServer()

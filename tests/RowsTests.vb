@@ -1,7 +1,7 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Xunit
 
-' Jobs 16, 17 and 19: order, invoice and supply rows, moving rows, and invoice row penalties.
+' Order, invoice and supply rows, moving rows, and invoice row penalties.
 Public Class RowsTests
 
     Private ReadOnly t As New TestServer()

@@ -1,7 +1,7 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Xunit
 
-' Jobs 9 to 15: the sales invoice.
+' The sales invoice.
 Public Class SDInvoiceTests
 
     Private ReadOnly t As New TestServer()

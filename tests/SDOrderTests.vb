@@ -1,7 +1,7 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Xunit
 
-' Jobs 3 to 6 and 8: the sales order.
+' The sales order.
 Public Class SDOrderTests
 
     Private ReadOnly t As New TestServer()

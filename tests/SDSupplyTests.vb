@@ -1,7 +1,7 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Xunit
 
-' Jobs 20 and 21: the supply order.
+' The supply order.
 Public Class SDSupplyTests
 
     Private ReadOnly t As New TestServer()

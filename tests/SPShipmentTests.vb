@@ -1,7 +1,7 @@
 Imports Mellaria.SAF.SAFTypeLibNET
 Imports Xunit
 
-' Jobs 22 to 24: the shipment worklist.
+' The shipment worklist.
 Public Class SPShipmentTests
 
     Private ReadOnly t As New TestServer()
